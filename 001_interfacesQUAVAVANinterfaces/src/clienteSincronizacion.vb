@@ -15,7 +15,7 @@ Public MustInherit Class clienteSincronizacion
         ByVal p_dts_datos As System.Data.DataSet, _
         ByVal p_dts_tipoDatos As System.Data.DataSet, _
         ByVal p_dtr_configuracionSinc As System.Data.DataRow, _
-        ByVal p_enu_tipoEnvio As interfaces.QUAVAVAN.interfaces.clienteSincronizacion.enu_tipoEnvio _
+        ByVal p_enu_tipoEnvio As Global.interfaces.QUAVAVAN.interfaces.clienteSincronizacion.enu_tipoEnvio _
     )
     
     Public MustOverride Sub s_extraerInfo()

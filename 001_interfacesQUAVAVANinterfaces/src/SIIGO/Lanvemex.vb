@@ -9,7 +9,7 @@ Namespace SIIGO
 Public Class Lanvemex
     Inherits clienteSincronizacion
     
-    Public Overrides Sub s_enviarInformacion(ByVal p_dts_datos As System.Data.DataSet, ByVal p_dts_tipoDatos As System.Data.DataSet, ByVal p_dtr_configuracionSinc As System.Data.DataRow, ByVal p_enu As interfaces.QUAVAVAN.interfaces.clienteSincronizacion.enu_tipoEnvio)
+    Public Overrides Sub s_enviarInformacion(ByVal p_dts_datos As System.Data.DataSet, ByVal p_dts_tipoDatos As System.Data.DataSet, ByVal p_dtr_configuracionSinc As System.Data.DataRow, ByVal p_enu As Global.interfaces.QUAVAVAN.interfaces.clienteSincronizacion.enu_tipoEnvio)
         Dim dt_productos As System.Data.DataTable
         Dim dt_impuestos As System.Data.DataTable
         Dim str_nombreArchivo As String
