@@ -135,13 +135,15 @@ Partial Class controles_doc_inc_detalle
         If m_dtt_items.Rows.Count > 0 Then
             Dim i As Integer = 0
             For Each ROW As GridViewRow In grd_items.Rows
+                ' Grid rows come in tree order: take the item of this row, not the i-th loaded item.
+                Dim fila As DataRow = m_dtt_items.Select("id=" & m_dtt_tableFinal.Rows(i)("id"))(0)
                 Dim t_str_docOrigen As String = ""
 
                 Dim t_str_docSugerido As String = ""
 
 
-                If m_dtt_items.Rows(i).Item("doc_itemDocumento_padre_id_documento") > 0 Then
-                    Dim obj_documento As capadatos.samm_datos.doc_documento = New capadatos.samm_datos.doc_documento(CInt(m_dtt_items.Rows(i).Item("doc_itemDocumento_padre_id_documento")), web.f_int_usuarioActual())
+                If fila.Item("doc_itemDocumento_padre_id_documento") > 0 Then
+                    Dim obj_documento As capadatos.samm_datos.doc_documento = New capadatos.samm_datos.doc_documento(CInt(fila.Item("doc_itemDocumento_padre_id_documento")), web.f_int_usuarioActual())
                     If obj_documento.a_int_id_tipodocumento() > 0 Then
                         Dim obj_tipoDocumento As capadatos.samm_datos.doc_tipoDocumento = New capadatos.samm_datos.doc_tipoDocumento(obj_documento.a_int_id_tipodocumento, -1)
                         t_str_docOrigen &= "<a href=""../../forms/doc/" + obj_tipoDocumento.a_str_tipoDocumento_codigo + ".aspx?id=" & obj_documento.a_int_id & """ target=""_blank"">" & New capadatos.samm_datos.doc_documento(obj_documento.a_int_id, -1).a_str_prefijo & " - " & New capadatos.samm_datos.doc_documento(obj_documento.a_int_id, -1).a_int_documento_numero & "</a><br />"
@@ -149,9 +151,9 @@ Partial Class controles_doc_inc_detalle
 
                 End If
 
-                If m_dtt_items.Rows(i).Item("id_documento") > 0 Then
+                If fila.Item("id_documento") > 0 Then
                     'Recorrer los items de pendienteDocumento, para obtener los documentos pendientes que se encuentran en estado pendiente=1
-                    Dim docSig As DataTable = capadatos.samm_datos.doc_pendienteDocumento_doc_itemDocumento.f_dttdoc_pendienteDocumento_doc_itemDocumentos("active = 1 and id_itemDocumento = " & m_dtt_items.Rows(i).Item("id"), "", "", web.f_str_empresaActual())
+                    Dim docSig As DataTable = capadatos.samm_datos.doc_pendienteDocumento_doc_itemDocumento.f_dttdoc_pendienteDocumento_doc_itemDocumentos("active = 1 and id_itemDocumento = " & fila.Item("id"), "", "", web.f_str_empresaActual())
 
                     If docSig.Rows.Count > 0 Then
                         ' Only the first active pending document is linked as the suggested one.
@@ -263,8 +265,8 @@ Partial Class controles_doc_inc_detalle
             chbValores.Items(6).Attributes.Add("style", "display:block")
             chbValores.Items(7).Attributes.Add("style", "display:block")
         Else
-            chbValores.Items(2).Attributes.Add("style", "display:none")
-            chbValores.Items(3).Attributes.Add("style", "display:none")
+            chbValores.Items(6).Attributes.Add("style", "display:none")
+            chbValores.Items(7).Attributes.Add("style", "display:none")
         End If
         Dim cantidadMostrar = New capadatos.samm_datos.doc_documento(Me.a_int_idRegistro, web.f_int_usuarioActual()).a_int_id_tipodocumento
         ' Only document type 2 keeps item 17.
@@ -300,9 +302,7 @@ Partial Class controles_doc_inc_detalle
         columnasVisibles = columnas.Split(",")
 
 
-        ' A saved preference counts as custom only when something is discarded and at least one
-        ' saved value is not in the discard list.
-        If listaItemsDescartar.Count > 0 Then
+        ' A saved preference counts as custom when at least one saved value is not in the discard list.
             If (columnasVisibles.Length <> 1 OrElse Not String.IsNullOrEmpty(columnasVisibles(0))) Then
                 For Each columnavisible As String In columnasVisibles
                     ' Saved values must be integers, because CType throws on any other text.
@@ -313,8 +313,6 @@ Partial Class controles_doc_inc_detalle
                     End If
                 Next
             End If
-
-        End If
 
         ' An empty preference splits into one empty element and counts as no preference. In that
         ' case, or when the preference is not custom, only the discarded columns are hidden. The

@@ -544,7 +544,7 @@ Namespace ASW
             If str_ruta <> "" Then
                 Dim writer As System.IO.StreamWriter
 
-                writer = System.IO.File.AppendText(str_ruta & "\INSASW.txt")
+                writer = System.IO.File.AppendText(str_ruta & "/INSASW.txt")
                 For Each consulta As String In arl_consultas
                     writer.WriteLine(consulta)
                 Next

@@ -49,9 +49,9 @@ Public Class Lanvemex
         Dim p_str_dir As String
         Dim p_str_file As String
         ' No separator is added before the subfolder, so the folder setting must end with a
-        ' backslash.
+        ' separator.
         p_str_dir = New AppSettingsReader().GetValue("carpetaArchivos", GetType(String)) & p_str_subcarpeta
-        p_str_file = New AppSettingsReader().GetValue("carpetaArchivos", GetType(String)) & p_str_subcarpeta & "\" & p_str_nombre & "." & p_str_extension
+        p_str_file = New AppSettingsReader().GetValue("carpetaArchivos", GetType(String)) & p_str_subcarpeta & "/" & p_str_nombre & "." & p_str_extension
         If Not My.Computer.FileSystem.DirectoryExists(p_str_dir) Then
             My.Computer.FileSystem.CreateDirectory(p_str_dir)
         End If

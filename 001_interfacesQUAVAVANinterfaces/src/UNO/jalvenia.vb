@@ -53,7 +53,7 @@ Namespace UNO
                         Dim i As Integer = 0
                         For i = 0 To v_dtv_todosLasTablas.Count - 1
                             If v_dtv_todosLasTablas(i).Item("orden") <> 0 Then
-                                v_str_tipoDato = f_str_buscarDato(v_dtv_todosLasTablas(i)("campoReplica"), IIf(v_int_id_tablaPadre = v_dtv_todosLasTablas(i)("id_tabla"), True, False), p_dts_datos)
+                                v_str_tipoDato = f_str_buscarDato(v_dtv_todosLasTablas(i)("campoReplica"), IIf(v_int_id_tablaPadre = v_dtv_todosLasTablas(i)("id_tabla"), True, False), p_dts_datos, v_dtr_datos)
                                 v_str_tipoDato = f_str_(v_str_tipoDato, v_dtv_todosLasTablas(i)("tipoDato"), v_dtv_todosLasTablas(i)("longitud"), v_dtv_todosLasTablas(i)("longitudDecimal"))
                                 v_arch.Write(v_str_tipoDato)
                             End If
@@ -67,8 +67,11 @@ Namespace UNO
         End Sub
 
         '-----------------------------------------------
-        Private Function f_str_buscarDato(ByRef p_campoReplicaABuscar As String, ByRef p_bol_idPadre As Boolean, ByRef p_dts_datos As DataSet) As String
+        Private Function f_str_buscarDato(ByRef p_campoReplicaABuscar As String, ByRef p_bol_idPadre As Boolean, ByRef p_dts_datos As DataSet, ByVal p_dtr_fila As DataRow) As String
             '-----------------------------------------------
+            If p_dtr_fila.Table.Columns.Contains(p_campoReplicaABuscar) Then
+                Return IIf(IsDBNull(p_dtr_fila(p_campoReplicaABuscar)), "", p_dtr_fila(p_campoReplicaABuscar))
+            End If
             Dim v_str_respuesta As String = "Error No se encontro ese Dato"
             Dim v_dtr_datos As DataRow
             For Each v_dtt_datos As DataTable In p_dts_datos.Tables
@@ -215,7 +218,7 @@ Namespace UNO
         Private Function str_seleccionarArchivoExportacion(ByVal p_str_extension As String, ByVal p_str_nombre As String, ByVal p_str_subcarpeta As String) As String
             '-----------------------------------------------
             Dim v_str_nombreArchivoExportar As String
-            v_str_nombreArchivoExportar = New Configuration.AppSettingsReader().GetValue("carpetaArchivos", GetType(System.String)) & p_str_subcarpeta & "\" & p_str_nombre & "." & p_str_extension
+            v_str_nombreArchivoExportar = New Configuration.AppSettingsReader().GetValue("carpetaArchivos", GetType(System.String)) & p_str_subcarpeta & "/" & p_str_nombre & "." & p_str_extension
             Dim v_arch As FileStream = File.Create(v_str_nombreArchivoExportar)
 
             v_arch.Close()

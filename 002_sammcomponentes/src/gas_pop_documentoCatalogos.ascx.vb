@@ -135,7 +135,7 @@ Partial Public Class controles_gas_pop_documentoCatalogos
             Dim doc_enDB As New capadatos.samm_datos.doc_documento(id_documento, samm_web.web.f_int_usuarioActual)
             For Each dtrTipoDocumento As DataRow In p_dtt_estadosLector.Rows
                 For Each str_datosCat As String In str_catalogo.Split(",")
-                    Dim dttLecturas As DataTable = capadatos.samm_datos.doc_itemDocumento.f_dttdoc_itemDocumentos("id_catalogo in (" & str_datosCat & ") and doc_documento_id_subtipoDocumento in (" & dtrTipoDocumento("doc_subtipoDocumento_origen_id_tipoDocumento") & ") and doc_documento_id_tercero_cliente =" & doc_enDB.a_int_id_tercero_cliente, "id desc", "top " & p_int_cantidadRegistros & " id,itemDocumento,doc_documento_id_estadoTipoDocumento,doc_documento_fecha_fh,id_documento,doc_documento_prefijo,cat_catalogo_catalogo,cat_catalogo_codigoinventario,id_catalogo,(select estadotipodocumento from doc_estadotipodocumento where id = doc_documento_id_estadoTipoDocumento) as estado ,doc_documento_documento_numero", samm_web.web.f_str_empresaActual)
+                    Dim dttLecturas As DataTable = capadatos.samm_datos.doc_itemDocumento.f_dttdoc_itemDocumentos("id_catalogo in (" & str_datosCat & ") and doc_documento_id_subtipoDocumento in (" & dtrTipoDocumento("id_subtipoDocumento_origen") & ") and doc_documento_id_tercero_cliente =" & doc_enDB.a_int_id_tercero_cliente, "id desc", "top " & p_int_cantidadRegistros & " id,itemDocumento,doc_documento_id_estadoTipoDocumento,doc_documento_fecha_fh,id_documento,doc_documento_prefijo,cat_catalogo_catalogo,cat_catalogo_codigoinventario,id_catalogo,(select estadotipodocumento from doc_estadotipodocumento where id = doc_documento_id_estadoTipoDocumento) as estado ,doc_documento_documento_numero", samm_web.web.f_str_empresaActual)
                     For Each dtrDatosLecturas As DataRow In dttLecturas.Rows
                         Dim dttViewDocs As New DataView(dttDocumentos)
                         dttViewDocs.RowFilter = "id = " & dtrDatosLecturas("id")
@@ -213,7 +213,7 @@ Partial Public Class controles_gas_pop_documentoCatalogos
                 For Each Campo As DataControlField In columnasDTT
                     If Campo.HeaderText <> "" Then
                         If Campo.HeaderText.Contains(",") Then
-                            Campo.HeaderText = samm_web.web.f_str_textoDesdeArchivoRecurso(Campo.HeaderText.Split(",")(0), Campo.HeaderText.Split(",")(0))
+                            Campo.HeaderText = samm_web.web.f_str_textoDesdeArchivoRecurso(Campo.HeaderText.Split(",")(0), Campo.HeaderText.Split(",")(1))
                         End If
                     End If
 

@@ -1,0 +1,22 @@
+''' <summary>
+''' Host page of inc_detalle, in the place of the system's document pages: shows the items of
+''' the document given as id= in the query string.
+''' </summary>
+Public Class forms_doc_detalle
+    Inherits samm_web.FormularioASPX
+
+    Protected WithEvents ctl_detalle As controles_doc_inc_detalle
+
+    Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        MyBase.OnLoad(e)
+        If Not IsPostBack Then
+            ctl_detalle.s_enlazar(CInt(Request.QueryString("id")))
+            Return
+        End If
+        ' Mono 6.8 drops the ticks posted to a CheckBoxList before Load: put them back for the click.
+        Dim chb As CheckBoxList = CType(ctl_detalle.FindControl("chbValores"), CheckBoxList)
+        For i As Integer = 0 To chb.Items.Count - 1
+            chb.Items(i).Selected = Request.Form(chb.UniqueID & "$" & i) = "on"
+        Next
+    End Sub
+End Class
