@@ -1,7 +1,7 @@
 #!/bin/bash
 # bash build.sh        builds every project
 # bash build.sh db     creates the databases samm (samm/samm.sql) and erp (stubs/erp.sql)
-# bash build.sh test   builds, creates the databases, starts the site, runs every test and stops the site
+# bash build.sh test   creates the databases, builds and starts the site, runs every test and stops the site
 set -e
 cd "$(dirname "$0")"
 export MONO_IOMAP=all PGOPTIONS="-c client_min_messages=warning"
@@ -12,9 +12,9 @@ db)
   psql "$PG dbname=samm" -q -v ON_ERROR_STOP=1 -f samm/samm.sql > /dev/null
   if [ -f stubs/erp.sql ]; then psql "$PG dbname=erp" -q -v ON_ERROR_STOP=1 -f stubs/erp.sql > /dev/null; fi ;;
 test)
-  bash build.sh
   bash build.sh db
-  if [ -f site.sh ]; then bash site.sh start; trap 'bash site.sh stop' EXIT; fi
+  bash site.sh start
+  trap 'bash site.sh stop' EXIT
   mono "$(dotnet nuget locals global-packages -l | sed 's/^[^:]*: *//')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/*/bin/Debug/net48/*.Tests.dll ;;
 *)
   dotnet build build.proj -nologo -v q ;;

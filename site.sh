@@ -1,5 +1,5 @@
 #!/bin/bash
-# bash site.sh start   builds the site's projects, lays out site/ and serves it on http://127.0.0.1:8080
+# bash site.sh start   builds (build.sh), lays out site/ and serves it on http://127.0.0.1:8080
 #                      (nginx in front of fastcgi-mono-server4 on 127.0.0.1:9000; logs in run/)
 # bash site.sh stop    stops both
 # Needs the Debian packages mono-complete, mono-fastcgi-server4 and nginx-light, and the database samm.
@@ -19,12 +19,7 @@ f_estado() {
 }
 
 s_construir() {
-  local proyectos="004_sammweb/src/sammweb.csproj stubs/signin/signin.csproj"
-  proyectos="$proyectos $(ls 002_sammcomponentes/src/*.vbproj 2>/dev/null || true)"
-  for p in $proyectos; do
-    dotnet build "$p" -nologo -v q | grep -E " error |rror\(s\)" | sort -u
-    [ "${PIPESTATUS[0]}" = 0 ] || { echo "no se pudo construir $p"; exit 1; }
-  done
+  bash build.sh
 }
 
 # site/: web.config, the markup at the paths its class names give (controles_doc_inc_detalle ->

@@ -15,12 +15,13 @@ Namespace capadatos.samm_datos
 
         Public Sub New(ByVal p_int_id As Integer, ByVal p_obj_usuario As Object)
             If p_int_id <= 0 Then Return
-            For Each tipo As Type In f_lst_niveles()
+            Dim lst_niveles As List(Of Type) = f_lst_niveles()
+            For Each tipo As Type In lst_niveles
                 Dim dtt As DataTable = f_dtt_ejecutarcomando("select * from " & tipo.Name & " where id=@p0", p_int_id)
                 If dtt.Rows.Count = 0 Then Continue For
                 Dim fila As DataRow = dtt.Rows(0)
                 a_int_id = p_int_id
-                If tipo Is f_lst_niveles()(0) Then
+                If tipo Is lst_niveles(0) Then
                     m_str_uid = fila("uid")
                     m_str_eid = fila("eid")
                 End If

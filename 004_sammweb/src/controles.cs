@@ -68,20 +68,12 @@ namespace samm_controles {
     }
   }
 
-  /// <summary>A search box that keeps the chosen value (a_str_valor).</summary>
+  /// <summary>A search box that keeps the chosen value in its text.</summary>
   public class controles_busquedaAvanzada : TextBox {
-    public string a_str_valor {
-      get { return Text; }
-      set { Text = value; }
-    }
   }
 
-  /// <summary>A search box that keeps several chosen values, separated by commas (a_str_valores).</summary>
+  /// <summary>A search box that keeps several chosen values in its text, separated by commas.</summary>
   public class controles_general_busquedaAvanzadaMultiple : TextBox {
-    public string a_str_valores {
-      get { return Text; }
-      set { Text = value; }
-    }
   }
 
   /// <summary>The attachments (gen_adjunto rows) of one record, as links.</summary>

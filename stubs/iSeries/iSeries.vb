@@ -27,18 +27,13 @@ Namespace IBM.Data.DB2.iSeries
 
     Public Class iDB2Command
         Private ReadOnly cmd As OdbcCommand
-        Private con As iDB2Connection
 
         Public Sub New(commandText As String)
             cmd = New OdbcCommand(commandText)
         End Sub
 
-        Public Property Connection As iDB2Connection
-            Get
-                Return con
-            End Get
+        Public WriteOnly Property Connection As iDB2Connection
             Set(value As iDB2Connection)
-                con = value
                 cmd.Connection = value.odbc
             End Set
         End Property

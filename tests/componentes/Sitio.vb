@@ -2,23 +2,17 @@ Imports System.Net
 Imports System.Net.Http
 
 ''' <summary>
-''' The tests make their own rows in DB samm (env SAMM_DB, else the contract's connection string)
-''' and use the site at SAMM_URL, signed in through /ingreso.ashx.
+''' The tests make their own rows in DB samm (through the data layer, connection string "samm" of
+''' App.config) and use the site at SAMM_URL, signed in through /ingreso.ashx.
 ''' </summary>
 Public Module Sitio
     Public ReadOnly Url As String = If(Environment.GetEnvironmentVariable("SAMM_URL"), "http://127.0.0.1:8080").TrimEnd("/"c)
-    Private ReadOnly Cnx As String = If(Environment.GetEnvironmentVariable("SAMM_DB"), "Host=127.0.0.1;Port=5432;Database=samm;Username=samm;Password=samm;Search Path=dbo")
     Private ReadOnly Marca As String = DateTime.Now.Ticks.ToString()
 
+    ''' <summary>The first cell of the query's answer (Nothing when it has no rows).</summary>
     Public Function Sql(ByVal p_str_sql As String, ByVal ParamArray valores() As Object) As Object
-        Using c As New Npgsql.NpgsqlConnection(Cnx)
-            c.Open()
-            Dim cmd As New Npgsql.NpgsqlCommand(p_str_sql, c)
-            For i As Integer = 0 To valores.Length - 1
-                cmd.Parameters.AddWithValue("p" & i, valores(i))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
+        Dim dtt As DataTable = capadatos.samm_datos.tablas.f_dtt_ejecutarcomando(p_str_sql, valores)
+        Return If(dtt.Rows.Count > 0, dtt.Rows(0)(0), Nothing)
     End Function
 
     ''' <summary>Inserts a row of company '01' and gives its id.</summary>

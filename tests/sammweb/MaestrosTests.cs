@@ -3,7 +3,8 @@ using System.Collections.Generic;
 using System.Net;
 using System.Net.Http;
 using System.Text.RegularExpressions;
-using Npgsql;
+using System.Data;
+using capadatos.samm_datos;
 using Xunit;
 
 namespace sammweb.Tests {
@@ -13,19 +14,13 @@ namespace sammweb.Tests {
   /// </summary>
   public class MaestrosTests {
     static readonly string Url = Environment.GetEnvironmentVariable("SAMM_URL") ?? "http://127.0.0.1:8080";
-    static readonly string Db = Environment.GetEnvironmentVariable("SAMM_DB") ?? "Host=127.0.0.1;Port=5432;Database=samm;Username=samm;Password=samm;Search Path=dbo";
     static readonly string Eid = "t" + DateTime.Now.Ticks;
     const string Pagina = "/forms/gen/maestros.aspx";
 
+    /// <summary>The first cell of the query's answer (null when it has no rows), through the data layer.</summary>
     static object Sql(string sql, params object[] valores) {
-      using (NpgsqlConnection cnx = new NpgsqlConnection(Db)) {
-        cnx.Open();
-        NpgsqlCommand cmd = new NpgsqlCommand(sql, cnx);
-        for (int i = 0; i < valores.Length; i++) {
-          cmd.Parameters.AddWithValue("p" + i, valores[i]);
-        }
-        return cmd.ExecuteScalar();
-      }
+      DataTable dtt = tablas.f_dtt_ejecutarcomando(sql, valores);
+      return dtt.Rows.Count > 0 ? dtt.Rows[0][0] : null;
     }
 
     /// <summary>A new role with these page permissions and a user of it in the test company.</summary>
