@@ -52,9 +52,16 @@ Public Class Navegador
         Return html
     End Function
 
-    ''' <summary>Posts the page back with its hidden fields and the given ones, as a click on the image button.</summary>
+    ''' <summary>
+    ''' Posts the page back with its hidden fields and the given ticked boxes, as a click on the image button:
+    ''' each box under its name with its value attribute, or "on" where it has none, as a browser does.
+    ''' </summary>
     Public Function Enviar(ByVal ruta As String, ByVal html As String, ByVal boton As String, ByVal ParamArray campos() As String) As String
-        Dim lst As New List(Of String)(campos.Select(Function(c) WebUtility.UrlEncode(c) & "=on"))
+        Dim lst As New List(Of String)
+        For Each c As String In campos
+            Dim valor As Match = Regex.Match(Regex.Match(html, "<input[^>]* name=""" & Regex.Escape(c) & """[^>]*>").Value, " value=""([^""]*)""")
+            lst.Add(WebUtility.UrlEncode(c) & "=" & If(valor.Success, WebUtility.UrlEncode(WebUtility.HtmlDecode(valor.Groups(1).Value)), "on"))
+        Next
         For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
             lst.Add(WebUtility.UrlEncode(m.Groups(1).Value) & "=" & WebUtility.UrlEncode(WebUtility.HtmlDecode(m.Groups(2).Value)))
         Next

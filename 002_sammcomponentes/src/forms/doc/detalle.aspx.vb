@@ -9,14 +9,6 @@ Public Class forms_doc_detalle
 
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         MyBase.OnLoad(e)
-        If Not IsPostBack Then
-            ctl_detalle.s_enlazar(CInt(Request.QueryString("id")))
-            Return
-        End If
-        ' Mono 6.8 drops the ticks posted to a CheckBoxList before Load: put them back for the click.
-        Dim chb As CheckBoxList = CType(ctl_detalle.FindControl("chbValores"), CheckBoxList)
-        For i As Integer = 0 To chb.Items.Count - 1
-            chb.Items(i).Selected = Request.Form(chb.UniqueID & "$" & i) = "on"
-        Next
+        If Not IsPostBack Then ctl_detalle.s_enlazar(CInt(Request.QueryString("id")))
     End Sub
 End Class
