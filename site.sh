@@ -28,7 +28,7 @@ s_armar() {
   rm -rf "$SITIO"
   mkdir -p "$SITIO/bin"
   cp 004_sammweb/src/web.config "$SITIO/"
-  cp -r 004_sammweb/src/forms 004_sammweb/src/imagenes "$SITIO/"
+  cp -r 004_sammweb/src/forms 004_sammweb/src/imagenes 004_sammweb/src/scripts "$SITIO/"
   for d in 004_sammweb/src stubs/signin 002_sammcomponentes/src; do
     if [ -d "$d/bin/Debug/net48" ]; then cp "$d"/bin/Debug/net48/*.dll "$SITIO/bin/"; fi
   done
