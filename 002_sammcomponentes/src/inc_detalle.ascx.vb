@@ -303,16 +303,16 @@ Partial Class controles_doc_inc_detalle
 
 
         ' A saved preference counts as custom when at least one saved value is not in the discard list.
-            If (columnasVisibles.Length <> 1 OrElse Not String.IsNullOrEmpty(columnasVisibles(0))) Then
-                For Each columnavisible As String In columnasVisibles
-                    ' Saved values must be integers, because CType throws on any other text.
-                    ' bti_aceptar_Click writes only item values.
-                    If Not listaItemsDescartar.Contains(CType(columnavisible, Integer)) Then
-                        PrefPersonalizada = True
-                        Exit For
-                    End If
-                Next
-            End If
+        If (columnasVisibles.Length <> 1 OrElse Not String.IsNullOrEmpty(columnasVisibles(0))) Then
+            For Each columnavisible As String In columnasVisibles
+                ' Saved values must be integers, because CType throws on any other text.
+                ' bti_aceptar_Click writes only item values.
+                If Not listaItemsDescartar.Contains(CType(columnavisible, Integer)) Then
+                    PrefPersonalizada = True
+                    Exit For
+                End If
+            Next
+        End If
 
         ' An empty preference splits into one empty element and counts as no preference. In that
         ' case, or when the preference is not custom, only the discarded columns are hidden. The
