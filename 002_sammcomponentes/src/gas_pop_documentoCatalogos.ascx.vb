@@ -97,6 +97,7 @@ Partial Public Class controles_gas_pop_documentoCatalogos
                 a_dtr_fila.Delete()
             End If
         Next
+        p_dtt_estadosLector.AcceptChanges()
 
         Dim str_catalogo As String = f_str_listaEnteros(p_str_Catalogo)
         Dim id_documento As String = p_int_idDocumentoActual
