@@ -66,6 +66,7 @@ http {
   server {
     listen 127.0.0.1:8080;
     root $SITIO;
+    charset utf-8;
     location / {
       include /etc/nginx/fastcgi_params;
       fastcgi_param PATH_INFO "";

@@ -49,6 +49,7 @@ Public Class Navegador
         Dim r As HttpResponseMessage = cli.GetAsync(Url & ruta).Result
         Dim html As String = r.Content.ReadAsStringAsync().Result
         Assert.True(r.IsSuccessStatusCode, html)
+        Assert.Equal("utf-8", r.Content.Headers.ContentType.CharSet)
         Return html
     End Function
 
