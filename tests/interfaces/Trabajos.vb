@@ -33,6 +33,23 @@ Public Class Trabajos
         Return t
     End Function
 
+    ''' <summary>The exception of the job, run while samm refuses catalogue rows with code R200.</summary>
+    Shared Function Rechazando(ByVal ParamArray a() As String) As Exception
+        Samm("alter table cat_catalogo add constraint rechazo check (catalogo_codigo <> 'R200') not valid")
+        Try
+            Return Record.Exception(Sub() Ej(a))
+        Finally
+            Samm("alter table cat_catalogo drop constraint rechazo")
+        End Try
+    End Function
+
+    ''' <summary>A copy of an input file with one text replaced, as a temporary file.</summary>
+    Shared Function Cambiado(ByVal archivo As String, ByVal texto As String, ByVal nuevo As String) As String
+        Dim copia As String = Path.GetTempFileName()
+        File.WriteAllText(copia, File.ReadAllText(ENT & archivo).Replace(texto, nuevo))
+        Return copia
+    End Function
+
     Shared Function Filas(ByVal t As DataTable) As String
         Return String.Join(";", From f As DataRow In t.Rows Select String.Join("|", f.ItemArray))
     End Function
@@ -55,6 +72,9 @@ Public Class Trabajos
     End Sub
 
     <Fact> Sub T03_telrezo_trae_repuestos_y_actividades()
+        ' a row that samm refuses stops the job with its error, and the date does not move
+        Assert.Contains("f_bln_traerRepuestos", Rechazando("telrezo", "repuestos", "20240101")?.Message)
+        Assert.Equal("", Aplicacion.f_str_parametroGeneral("fecharepuestos", "interfaz", "01"))
         Assert.Equal("True", Ej("telrezo", "repuestos", "20240101"))
         Assert.Equal("A300|5|80|True|9001;R100|3|40|False|9001;R200|3|30|False|9001;R400|3|12.25|True|0", Filas(Samm("select catalogo_codigo, id_subtipocatalogo, precioventa, esnacional, id_familia from cat_catalogo where uid='0000-ejemplo' order by catalogo_codigo")))
         Assert.Equal("R200|9001|False;R400|0|True", Filas(Samm("select c.catalogo_codigo, r.id_marca, r.vigente from cat_catalogo_repuesto r join cat_catalogo c on c.id=r.id where r.id<>9001 and r.uid='0000-ejemplo' order by 1")))
@@ -100,6 +120,9 @@ Public Class Trabajos
         Assert.Equal("R100|10|45.5000;R200|30|31.0000", Filas(Erp("select olprdc, ollin6, olsalp from srobsp where ollin6 > 0 order by olprdc")))
         Assert.Equal("OTS1|S001|20240115;OTS1|S001|20240115", Filas(Erp("select * from srobsa")))
         Assert.Equal(6, File.ReadAllLines("salida/INSASW.txt").Length)
+        ' an integer-typed value shorter than 8 characters is sent whole
+        Ej("telrezo", "enviar", ENT & "telrezo/datos.xml", Cambiado("telrezo/tipoDatos.xml", "OLOQTY</campoReplica><tipodato>0", "OLOQTY</campoReplica><tipodato>1"), ENT & "telrezo/configuracion.xml")
+        Assert.Contains("values ('OTS1','R100','4','10',", File.ReadAllLines("salida/INSASW.txt")(6))
     End Sub
 
     <Fact> Sub T09_jalvenia_lee_filas_por_ODBC()
@@ -108,6 +131,8 @@ Public Class Trabajos
     End Sub
 
     <Fact> Sub T10_jalvenia_trae_clientes()
+        ' a blank fixed-width status is empty: inactive
+        Erp("update srona set nastat = ' ' where nanum = 'S001'")
         Assert.Equal("True", Ej("jalvenia", "clientes", "20240101"))
         ' S002 has the NIT of S001, so it is not created again
         Assert.Equal("900100|TALLER NORTE|2", Filas(Samm("select tercero_nit, tercero, id_estadotercero from ter_tercero where uid='0000-ejemplo'")))
@@ -115,6 +140,8 @@ Public Class Trabajos
     End Sub
 
     <Fact> Sub T11_jalvenia_trae_repuestos()
+        Assert.Contains("f_bln_traerRepuestos", Rechazando("jalvenia", "repuestos", "20240101")?.Message)
+        Assert.Equal("", Aplicacion.f_str_parametroGeneral("fecharepuestos", "interfaz", "01"))
         Assert.Equal("True", Ej("jalvenia", "repuestos", "20240101"))
         Assert.Equal("A300|3|80|9001;R100|3|40|9001;R200|3|30|9001;R400|3|12.25|0", Filas(Samm("select catalogo_codigo, id_subtipocatalogo, precioventa, id_familia from cat_catalogo where uid='0000-ejemplo' order by 1")))
     End Sub
@@ -135,6 +162,7 @@ Public Class Trabajos
     End Sub
 
     <Fact> Sub T14_cylanix_envia_a_SAP()
+        Dim antes As String = Now.ToString("yyyyMMddHHmmss")
         Assert.Equal("enviado" & vbLf & "SAP recibió OCRD: OCRD(1), OCRD-CardCode(3)", Enviar("cylanix", "cylanix/sencillo.xml", "cylanix/tipoSencillo.xml", "cylanix/configSencillo.xml"))
         Assert.Equal("Add|CardCode|C900100", Filas(CType(Controlador.Recibidos(0), DataSet).Tables(0).DefaultView.ToTable(False, "OperacionRealizada", "Nombre", "Valor")))
         Enviar("cylanix", "cylanix/traslado.xml", "cylanix/tipoDatos.xml", "cylanix/configuracion.xml")
@@ -142,6 +170,10 @@ Public Class Trabajos
         ' f_str_valordato: an N14 date becomes yyyy-MM-dd, text is cut to its longitud; the line without itemcode is dropped
         Assert.Equal("DocNum|4;DocDate|2024-01-15;Comments|traslado de la requi", Filas(ds.Tables("OWTR-DocNum")))
         Assert.Equal("itemcode|R100|4|1;quantity|2|4|1", Filas(ds.Tables("WTR1-DocNum-1")))
+        ' the key tables' FechaHora has the 24-hour time of the send
+        For Each t As DataTable In {CType(Controlador.Recibidos(0), DataSet).Tables(0), ds.Tables("OWTR"), ds.Tables("WTR1-1")}
+            Assert.InRange(CStr(t.Rows(0)("FechaHora")), antes, Now.ToString("yyyyMMddHHmmss"))
+        Next
     End Sub
 
     <Fact> Sub T14b_cylanix_parte_el_cargo_en_repuestos_y_mano_de_obra()
@@ -149,6 +181,14 @@ Public Class Trabajos
         Assert.EndsWith("SAP recibió OIGE: OIGE(1), OIGE-DocNum(3), lineas-1(1), lineas-DocNum-1(3), lineas-2(1), lineas-DocNum-2(3)" & vbLf & "SAP recibió OINV: OINV(1), OINV-DocNum(3), lineas-1(1), lineas-DocNum-1(3)", r)
         Assert.Equal("R100;R200", String.Join(";", From t As DataTable In CType(Controlador.Recibidos(0), DataSet).Tables Where t.TableName.StartsWith("lineas-DocNum") Select t.Rows(0)("ValorColumna")))
         Assert.Equal("A300", CType(Controlador.Recibidos(1), DataSet).Tables("lineas-DocNum-1").Rows(0)("ValorColumna"))
+        ' a second detail table is split under the same two targets
+        Dim cargo As New DataSet()
+        cargo.ReadXml(ENT & "cylanix/cargo.xml")
+        cargo.Tables.Add("mano").Columns.Add("itemcode")
+        cargo.Tables("mano").Rows.Add("A310")
+        Dim archivo As String = Path.GetTempFileName()
+        cargo.WriteXml(archivo)
+        Assert.EndsWith("SAP recibió OINV: OINV(1), OINV-DocNum(3), mano-1(1), mano-DocNum-1(1)", Ej("cylanix", "enviar", archivo, ENT & "cylanix/tipoDatos.xml", ENT & "cylanix/configuracion.xml"))
     End Sub
 
     <Fact> Sub T15_cylanix_maneja_la_respuesta_de_SAP()

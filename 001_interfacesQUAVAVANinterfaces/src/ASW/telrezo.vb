@@ -287,7 +287,7 @@ Namespace ASW
                             .a_str_catalogo_codigo = .a_str_codigoInventario
                             .a_str_catalogo_actividad = fila("PGDESC")
                             .a_str_catalogo = .a_str_catalogo_actividad
-                            .f_strInsertar(p_str_uid, p_str_eidActual, Nothing)
+                            str_Error = .f_strInsertar(p_str_uid, p_str_eidActual, Nothing)
                         End With
                     Else
                         Dim repuesto As New cat_catalogo_repuesto(0)
@@ -304,7 +304,7 @@ Namespace ASW
                             .a_str_catalogo = .a_str_catalogo_repuesto
                             ' Only PGSTAT "D" marks the part as no longer current.
                             .a_bol_vigente = IIf(fila("PGSTAT") = "D", False, True)
-                            .f_strInsertar(p_str_uid, p_str_eidActual, Nothing)
+                            str_Error = .f_strInsertar(p_str_uid, p_str_eidActual, Nothing)
                         End With
                     End If
                 End If
@@ -317,9 +317,9 @@ Namespace ASW
         End Function
 
         ''' <summary>
-        ''' OLCORN is a three-character document prefix followed by its number. It must be at least
-        ''' three characters long. The item is matched on prefix, number and product OLPRDC. Rows
-        ''' with no matching item are skipped.
+        ''' OLCORN is a three-character document prefix followed by its number; a shorter one is
+        ''' reported like one without a number. The item is matched on prefix, number and product
+        ''' OLPRDC. Rows with no matching item are skipped.
         ''' </summary>
         Public Function f_bln_traerFacturas(ByVal p_str_query As String, ByVal p_strV_parametros() As String, ByVal p_str_eidActual As String, ByVal p_str_eidCatalogo As String, ByVal p_str_eidConfig As String, ByVal p_str_uid As String) As Boolean
             Dim as400 As New AS400Connection(m_str_cadenaConexion)
@@ -330,7 +330,7 @@ Namespace ASW
             For Each fila As DataRow In dtt_tabla.Rows
                 ' Only a numeric remainder reaches the filter below, where it is concatenated
                 ' without quotes.
-                If IsNumeric(fila("OLCORN").ToString.Substring(3)) Then
+                If fila("OLCORN").ToString.Length > 3 AndAlso IsNumeric(fila("OLCORN").ToString.Substring(3)) Then
                     Dim dtt_item As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("doc_documento_prefijo='" & fila("OLCORN").ToString.Substring(0, 3).Replace("'", "''") & "' and doc_documento_documento_numero=" & fila("OLCORN").ToString.Substring(3) & " and cat_catalogo_catalogo_codigo='" & fila("OLPRDC").ToString.Replace("'", "''") & "'", "", "id,doc_documento_prefijo as prefijo", "01")
                     If dtt_item.Rows.Count > 0 Then
                         Dim item As New doc_itemDocumento(dtt_item.Rows(0)("id"), 0)
@@ -393,7 +393,8 @@ Namespace ASW
                         .a_int_id_familia = int_ExisteCodigo(fila("PGPCA6").ToString.Trim, "gen_familia")
                         .a_str_catalogo_repuesto = fila("PGDESC")
                         .a_bol_vigente = IIf(fila("PGSTAT") = "D", False, True)
-                        str_Error = .f_strActualizar(Nothing)
+                        ' Added to the catalogue row's error, so that a failure of either update is reported.
+                        str_Error &= .f_strActualizar(Nothing)
                     End With
                 End If
 
@@ -594,13 +595,13 @@ Namespace ASW
 
         End Sub
         ''' <summary>
-        ''' Integer-typed values keep only their first eight characters ("123456789" becomes
-        ''' "12345678"). Shorter integer values throw.
+        ''' Integer-typed values keep at most their first eight characters ("2024011512" becomes
+        ''' "20240115"); shorter values ("4") are sent whole.
         ''' </summary>
         Private Function f_str_datoConFormato(ByVal p_str_valor As String, ByVal p_int_tipoDato As Integer) As String
             Select Case p_int_tipoDato
                 Case enu_tiposDato.entero
-                    Return p_str_valor.Substring(0, 8).Replace("'", "''")
+                    Return Left(p_str_valor, 8).Replace("'", "''")
                 Case Else
                     Return p_str_valor.Replace("'", "''")
             End Select
@@ -643,7 +644,7 @@ Namespace ASW
             Dim str_Error As String = ""
             Dim int_bodega As Integer = 0
             For Each fila As DataRow In dtt_traslados.Rows
-                If IsNumeric(fila("ITTEXT").ToString.Substring(3)) Then
+                If fila("ITTEXT").ToString.Length > 3 AndAlso IsNumeric(fila("ITTEXT").ToString.Substring(3)) Then
                     Dim dtt_item As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("doc_documento_prefijo='" & fila("ITTEXT").ToString.Substring(0, 3).Replace("'", "''") & "' and doc_documento_documento_numero=" & fila("ITTEXT").ToString.Substring(3) & " and cat_catalogo_catalogo_codigo='" & fila("ITPRDC").ToString.Replace("'", "''") & "'", "", "id,doc_documento_prefijo as prefijo", "01")
                     ' A numeric reference with no matching work-order item is skipped. It raises
                     ' no error and does not move the checkpoint.

@@ -52,7 +52,7 @@ Public Class SincronizacionHeinsohn
         'Valores
         l_dtr_datos = l_dtt_encabezadoLlave.NewRow()
         l_dtr_datos.Item(COL_OPERACIONREALIZADA) = p_enu_tipoSinc.ToString()
-        l_dtr_datos.Item(COL_FECHAHORA) = Format(Now, "yyyyMMddhhmmss")
+        l_dtr_datos.Item(COL_FECHAHORA) = Format(Now, "yyyyMMddHHmmss")
         l_dtr_datos.Item(COL_ORIGENDATOS) = m_str_nombreBaseDatos
         l_dtr_datos.Item(COL_NOMBRE) = p_str_nombreCampoLlave
 
@@ -117,7 +117,7 @@ Public Class SincronizacionHeinsohn
             'Valores
             l_dtr_datos = l_dtt_encabezadoLlave.NewRow()
             l_dtr_datos.Item(COL_OPERACIONREALIZADA) = p_enu_tipoSinc.ToString()
-            l_dtr_datos.Item(COL_FECHAHORA) = Format(Now, "yyyyMMddhhmmss")
+            l_dtr_datos.Item(COL_FECHAHORA) = Format(Now, "yyyyMMddHHmmss")
             l_dtr_datos.Item(COL_ORIGENDATOS) = m_str_nombreBaseDatos
             l_dtr_datos.Item(COL_NOMBRE) = p_str_nombreCampoLlave
 

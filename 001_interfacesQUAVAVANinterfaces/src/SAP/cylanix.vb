@@ -103,6 +103,7 @@ Public Class cylanix
             ' the part before "|" names the spare-parts target and the part after it names the
             ' labour target.
             If Me.f_bln_esCargoCylanix(p_dts_datos.Tables(0)) Then
+                str_nombreTabla = p_dts_datos.Tables(0).TableName
                 For int_index = 1 To p_dts_datos.Tables.Count - 1
                     Dim arr_repuestos As New ArrayList
                     Dim arr_manoDeObra As New ArrayList
@@ -116,27 +117,27 @@ Public Class cylanix
                             arr_manoDeObra.Add(registro)
                         End If
                     Next
-                    str_nombreTabla = p_dts_datos.Tables(0).TableName
                     ' Index 0 is always the header row, so a count above 1 means at least one
                     ' detail row exists. An empty group is not sent.
                     If arr_repuestos.Count > 1 Then
                         ' The header table is renamed before each send, so each dependent dataset
                         ' is built under its own target name. str_nombreTabla keeps the combined
-                        ' name for the second split.
+                        ' name, read once before the loop, for every split of every detail table.
                         p_dts_datos.Tables(0).TableName = str_nombreTabla.Split("|")(0)
-                        hsh_resultados = m_obj_sincronizacionZennebex.ElaborarDatasetDependiente(IIf(p_enu = clienteSincronizacion.enu_tipoEnvio.insercion, SincronizacionHeinsohn.enu_tipoSincronizacion.Add, SincronizacionHeinsohn.enu_tipoSincronizacion.Update), _
+                        hsh_resultados = f_hsh_resultado(hsh_resultados, m_obj_sincronizacionZennebex.ElaborarDatasetDependiente(IIf(p_enu = clienteSincronizacion.enu_tipoEnvio.insercion, SincronizacionHeinsohn.enu_tipoSincronizacion.Add, SincronizacionHeinsohn.enu_tipoSincronizacion.Update), _
                                                                                                  arr_repuestos.ToArray(GetType(DataRow)), _
                                                                                                  p_dts_tipoDatos, _
-                                                                                                 f_str_campoLlave(p_dts_tipoDatos.Tables(0)))
+                                                                                                 f_str_campoLlave(p_dts_tipoDatos.Tables(0))))
                     End If
                     ' When both groups are sent, this result replaces the spare-parts result in
-                    ' hsh_resultados. Only the last send reaches m_str_resultadoEnvioDatos.
+                    ' hsh_resultados, unless that send was refused: a refusal is kept, so it
+                    ' reaches m_str_resultadoEnvioDatos.
                     If arr_manoDeObra.Count > 1 Then
                         p_dts_datos.Tables(0).TableName = str_nombreTabla.Split("|")(1)
-                        hsh_resultados = m_obj_sincronizacionZennebex.ElaborarDatasetDependiente(IIf(p_enu = clienteSincronizacion.enu_tipoEnvio.insercion, SincronizacionHeinsohn.enu_tipoSincronizacion.Add, SincronizacionHeinsohn.enu_tipoSincronizacion.Update), _
+                        hsh_resultados = f_hsh_resultado(hsh_resultados, m_obj_sincronizacionZennebex.ElaborarDatasetDependiente(IIf(p_enu = clienteSincronizacion.enu_tipoEnvio.insercion, SincronizacionHeinsohn.enu_tipoSincronizacion.Add, SincronizacionHeinsohn.enu_tipoSincronizacion.Update), _
                                                                                              arr_manoDeObra.ToArray(GetType(DataRow)), _
                                                                                              p_dts_tipoDatos, _
-                                                                                             f_str_campoLlave(p_dts_tipoDatos.Tables(0)))
+                                                                                             f_str_campoLlave(p_dts_tipoDatos.Tables(0))))
                     End If
                 Next
 
@@ -149,10 +150,10 @@ Public Class cylanix
                     Next
                     ' Documents without the "|" marker are always sent as Add, whatever p_enu
                     ' says.
-                    hsh_resultados = m_obj_sincronizacionZennebex.ElaborarDatasetDependiente(SincronizacionHeinsohn.enu_tipoSincronizacion.Add, _
+                    hsh_resultados = f_hsh_resultado(hsh_resultados, m_obj_sincronizacionZennebex.ElaborarDatasetDependiente(SincronizacionHeinsohn.enu_tipoSincronizacion.Add, _
                                                                                              arr_itemsDocumentos.ToArray(GetType(DataRow)), _
                                                                                              p_dts_tipoDatos, _
-                                                                                             f_str_campoLlave(p_dts_tipoDatos.Tables(0)))
+                                                                                             f_str_campoLlave(p_dts_tipoDatos.Tables(0))))
                 Next
             End If
 
@@ -176,15 +177,15 @@ Public Class cylanix
     End Sub
 
     ''' <summary>
-    ''' Only Tables(1) is filtered. Rows with an empty itemcode are dropped before the details are
-    ''' split and sent.
+    ''' Only Tables(1) is filtered. Rows with an empty or missing itemcode are dropped before the
+    ''' details are split and sent.
     ''' </summary>
     Private Sub excepcionesTabla(ByVal p_dts As DataSet)
         If p_dts.Tables.Count > 1 Then
             If p_dts.Tables(1).Columns.Contains("itemcode") Then
                 Dim int_itemcode As Integer = 0
                 While int_itemcode < p_dts.Tables(1).Rows.Count
-                    If p_dts.Tables(1).Rows(int_itemcode).Item("itemcode") = "" Then
+                    If p_dts.Tables(1).Rows(int_itemcode).Item("itemcode").ToString() = "" Then
                         p_dts.Tables(1).Rows.RemoveAt(int_itemcode)
                     Else
                         ' The index moves only when nothing is removed, because RemoveAt shifts
@@ -283,7 +284,7 @@ Public Class cylanix
 
             For int_i = 0 To dvw_itemOTs.Count - 1
                 ' Only transfer items with a parent work-order item (id above 0) receive cost.
-                If dvw_itemOTs(int_i)("idItemOT") > 0 Then
+                If Not IsDBNull(dvw_itemOTs(int_i)("idItemOT")) AndAlso dvw_itemOTs(int_i)("idItemOT") > 0 Then
                     obj_itemOT = New capadatos.samm_datos.doc_itemDocumento(dvw_itemOTs(int_i)("idItemOT"), 0)
 
                     ' Adds to the existing cost and does not replace it. Example: cantidad 3 at
@@ -299,15 +300,29 @@ Public Class cylanix
 #End Region
 
     ''' <summary>
-    ''' A row with no afectaInventario column counts as labour. Otherwise the column value decides
-    ''' between spare part and labour.
+    ''' A row with no afectaInventario column, or no value in it, counts as labour. Otherwise the
+    ''' column value decides between spare part and labour.
     ''' </summary>
     Public Function f_bln_esRepuesto(ByVal p_dtr As DataRow) As Boolean
         If p_dtr.Table.Columns.Contains(Me.STR_COLUMNAAFECTAINVENTARIO) Then
-            Return p_dtr(Me.STR_COLUMNAAFECTAINVENTARIO)
+            Return Not IsDBNull(p_dtr(Me.STR_COLUMNAAFECTAINVENTARIO)) AndAlso p_dtr(Me.STR_COLUMNAAFECTAINVENTARIO)
         Else
             Return False
         End If
+    End Function
+
+    ''' <summary>
+    ''' The reply to keep after another send of the same document: a refused reply (empty first
+    ''' value) stays, so that a later accepted send does not hide it.
+    ''' </summary>
+    Private Shared Function f_hsh_resultado(ByVal p_hsh_anterior As Hashtable, ByVal p_hsh_nuevo As Hashtable) As Hashtable
+        If p_hsh_anterior IsNot Nothing Then
+            For Each str_dato As String In p_hsh_anterior.Values
+                If str_dato = "" Then Return p_hsh_anterior
+                Exit For
+            Next
+        End If
+        Return p_hsh_nuevo
     End Function
 
     ''' <summary>

@@ -41,29 +41,32 @@ Namespace UNO
             Dim v_dtr_datos As DataRow
             Dim v_int_id_tablaPadre As Integer
             v_arch = File.AppendText(str_seleccionarArchivoExportacion(v_str_tablaReplica, f_str_nombreArchivo(p_dts_datos.Tables(0), p_dts_tipoDatos.Tables(0), p_dtr_configuracionSinc.Item("TablaReplica")), p_dtr_configuracionSinc.Item("syn_tabla")))
-            For Each v_dtt_datos As DataTable In p_dts_datos.Tables
-                If v_int_tabla = 0 And p_dts_datos.Tables.Count > 1 Then
-                    v_int_id_tablaPadre = p_dtr_configuracionSinc("id")
-                    v_int_tabla += 1
-                Else
-                    v_int_id_tablaPadre = p_dtr_configuracionSinc("id")
-                    s_unirTablas(p_dts_tipoDatos, v_dtv_todosLasTablas, v_int_tabla + 1)
-                    For Each v_dtr_datos In v_dtt_datos.Rows
-                        '----si tiene mas datos se hacen otro for each
-                        Dim i As Integer = 0
-                        For i = 0 To v_dtv_todosLasTablas.Count - 1
-                            If v_dtv_todosLasTablas(i).Item("orden") <> 0 Then
-                                v_str_tipoDato = f_str_buscarDato(v_dtv_todosLasTablas(i)("campoReplica"), IIf(v_int_id_tablaPadre = v_dtv_todosLasTablas(i)("id_tabla"), True, False), p_dts_datos, v_dtr_datos)
-                                v_str_tipoDato = f_str_(v_str_tipoDato, v_dtv_todosLasTablas(i)("tipoDato"), v_dtv_todosLasTablas(i)("longitud"), v_dtv_todosLasTablas(i)("longitudDecimal"))
-                                v_arch.Write(v_str_tipoDato)
-                            End If
+            Try
+                For Each v_dtt_datos As DataTable In p_dts_datos.Tables
+                    If v_int_tabla = 0 And p_dts_datos.Tables.Count > 1 Then
+                        v_int_id_tablaPadre = p_dtr_configuracionSinc("id")
+                        v_int_tabla += 1
+                    Else
+                        v_int_id_tablaPadre = p_dtr_configuracionSinc("id")
+                        s_unirTablas(p_dts_tipoDatos, v_dtv_todosLasTablas, v_int_tabla + 1)
+                        For Each v_dtr_datos In v_dtt_datos.Rows
+                            '----si tiene mas datos se hacen otro for each
+                            Dim i As Integer = 0
+                            For i = 0 To v_dtv_todosLasTablas.Count - 1
+                                If v_dtv_todosLasTablas(i).Item("orden") <> 0 Then
+                                    v_str_tipoDato = f_str_buscarDato(v_dtv_todosLasTablas(i)("campoReplica"), IIf(v_int_id_tablaPadre = v_dtv_todosLasTablas(i)("id_tabla"), True, False), p_dts_datos, v_dtr_datos)
+                                    v_str_tipoDato = f_str_(v_str_tipoDato, v_dtv_todosLasTablas(i)("tipoDato"), v_dtv_todosLasTablas(i)("longitud"), v_dtv_todosLasTablas(i)("longitudDecimal"))
+                                    v_arch.Write(v_str_tipoDato)
+                                End If
+                            Next
+                            v_arch.WriteLine("")
                         Next
-                        v_arch.WriteLine("")
-                    Next
-                    v_int_tabla += 1
-                End If
-            Next
-            v_arch.Close()
+                        v_int_tabla += 1
+                    End If
+                Next
+            Finally
+                v_arch.Close()
+            End Try
         End Sub
 
         '-----------------------------------------------
@@ -293,7 +296,7 @@ Namespace UNO
                     v_obj_tercero = New ter_tercero(0)
                     With v_obj_tercero
                         .a_bol_esCliente = True
-                        .a_int_id_estadoTercero = IIf(v_dtr_datos("NASTAT") = "", enu_estadoTercero.INACTIVO, enu_estadoTercero.ACTIVO)
+                        .a_int_id_estadoTercero = IIf(v_dtr_datos("NASTAT").ToString.Trim = "", enu_estadoTercero.INACTIVO, enu_estadoTercero.ACTIVO)
                         .a_int_id_naturalezaTercero = 0
                         .a_int_id_zona = 0
                         .a_str_direccion = v_dtr_datos("NAADR2")
@@ -410,7 +413,10 @@ Namespace UNO
                     .a_str_tercero_nit = v_dtr_datos("NATREG").ToString.Trim
                     .a_str_contacto = v_dtr_datos("CMCONT").ToString.Trim
                     .a_str_telefono = v_dtr_datos("NFPHNO").ToString.Trim
-                    .f_strInsertar(p_str_uid, p_str_eidActual, Nothing)
+                    Dim v_str_msjError As String = .f_strInsertar(p_str_uid, p_str_eidActual, Nothing)
+                    If v_str_msjError <> "" Then
+                        Throw New Exception("" & Me.GetType.ToString & " f_obj_crearUnCliente " & v_str_msjError)
+                    End If
                 End With
                 v_obj_datos_sucursal = New ter_sucursal(0)
                 With v_obj_datos_sucursal
@@ -455,7 +461,7 @@ Namespace UNO
                         .a_str_catalogo_codigo = .a_str_codigoInventario
                         .a_str_catalogo_repuesto = v_dtr_datos("PGDESC")
                         .a_str_catalogo = .a_str_catalogo_repuesto
-                        .f_strInsertar(p_str_uid, p_str_eidActual, Nothing)
+                        v_str_msjError = .f_strInsertar(p_str_uid, p_str_eidActual, Nothing)
                     End With
                 End If
                 If v_str_msjError <> "" Then
