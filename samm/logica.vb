@@ -44,9 +44,11 @@ Namespace samm_logica
     Public Class Documento
         ''' <summary>
         ''' Works out the item's subtotal, discount, tax and total, inserts it (id 0) or updates it, and sums the
-        ''' document's totals from its items. Returns "" or the error.
+        ''' document's totals from its items. Returns "" or the error; with p_bol_validar, an item with no
+        ''' document is refused and not saved.
         ''' </summary>
         Public Shared Function f_str_guardarItemDocumento(ByVal p_obj_item As doc_itemDocumento, ByVal p_bol_validar As Boolean, ByVal p_str_uid As String, ByVal p_str_eid As String, ByVal p_int_usuario As Integer, ByVal p_bol_actualizarDocumento As Boolean, ByVal p_int_idPadre As Integer, ByVal p_str_nota As String) As String
+            If p_bol_validar AndAlso p_obj_item.a_int_id_documento = 0 Then Return "el ítem no tiene documento"
             With p_obj_item
                 .a_dbl_subtotalPlaneado = .a_dbl_cantidadPlaneado * .a_dbl_valorUnitarioPlaneado
                 .a_dbl_dtoPlaneado = .a_dbl_subtotalPlaneado * .a_dbl_porcdto / 100

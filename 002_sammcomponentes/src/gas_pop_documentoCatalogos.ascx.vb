@@ -136,7 +136,7 @@ Partial Public Class controles_gas_pop_documentoCatalogos
             Dim doc_enDB As New capadatos.samm_datos.doc_documento(id_documento, samm_web.web.f_int_usuarioActual)
             For Each dtrTipoDocumento As DataRow In p_dtt_estadosLector.Rows
                 For Each str_datosCat As String In str_catalogo.Split(",")
-                    Dim dttLecturas As DataTable = capadatos.samm_datos.doc_itemDocumento.f_dttdoc_itemDocumentos("id_catalogo in (" & str_datosCat & ") and doc_documento_id_subtipoDocumento in (" & dtrTipoDocumento("id_subtipoDocumento_origen") & ") and doc_documento_id_tercero_cliente =" & doc_enDB.a_int_id_tercero_cliente, "id desc", "top " & p_int_cantidadRegistros & " id,itemDocumento,doc_documento_id_estadoTipoDocumento,doc_documento_fecha_fh,id_documento,doc_documento_prefijo,cat_catalogo_catalogo,cat_catalogo_codigoinventario,id_catalogo,(select estadotipodocumento from doc_estadotipodocumento where id = doc_documento_id_estadoTipoDocumento) as estado ,doc_documento_documento_numero", samm_web.web.f_str_empresaActual)
+                    Dim dttLecturas As DataTable = capadatos.samm_datos.doc_itemDocumento.f_dttdoc_itemDocumentos("id_catalogo in (" & str_datosCat & ") and doc_documento_id_subtipoDocumento in (" & dtrTipoDocumento("id_subtipoDocumento_origen") & ") and doc_documento_id_tercero_cliente =" & doc_enDB.a_int_id_tercero_cliente & " and active=1", "id desc", "top " & p_int_cantidadRegistros & " id,itemDocumento,doc_documento_id_estadoTipoDocumento,doc_documento_fecha_fh,id_documento,doc_documento_prefijo,cat_catalogo_catalogo,cat_catalogo_codigoinventario,id_catalogo,(select estadotipodocumento from doc_estadotipodocumento where id = doc_documento_id_estadoTipoDocumento) as estado ,doc_documento_documento_numero", samm_web.web.f_str_empresaActual)
                     For Each dtrDatosLecturas As DataRow In dttLecturas.Rows
                         Dim dttViewDocs As New DataView(dttDocumentos)
                         dttViewDocs.RowFilter = "id = " & dtrDatosLecturas("id")
@@ -149,8 +149,8 @@ Partial Public Class controles_gas_pop_documentoCatalogos
 
             Dim dtrcatalogo As DataRow
             For Each str_idCatalogo As String In str_catalogo.Split(",")
-                dtrcatalogo = dtd_datosCatalogo.[Select]("id=" & str_idCatalogo)(0)
-                If dtrcatalogo.Table.Rows.Count > 0 Then
+                dtrcatalogo = dtd_datosCatalogo.[Select]("id=" & str_idCatalogo).FirstOrDefault()
+                If dtrcatalogo IsNot Nothing Then
                     Dim datosRow As DataRow = tableItem.NewRow
                     datosRow("id") = dtrcatalogo("id")
                     datosRow("Catalogo") = dtrcatalogo("Catalogo")
@@ -195,10 +195,10 @@ Partial Public Class controles_gas_pop_documentoCatalogos
                                         dtrEquipo = dttnombreEquipo.Rows(dttnombreEquipo.Rows.Count - 1)
                                         nombreCliente = dtrEquipo("equipo")
                                     End If
-                                    datosRow("Documentos") &= "<tr><td style='width:300px;'><a target=""_blank"" href='../../forms/doc/doc_documento.aspx?id=" & dtrDocumentos("id_documento") & "'>" & dtrDocumentos("doc_documento_prefijo") & " - " & dtrDocumentos("doc_documento_documento_numero") & "</a></td>" & _
-                                                                "<td style='width:200px;'>" & dtrDocumentos("estado") & "</td>" & _
+                                    datosRow("Documentos") &= "<tr><td style='width:300px;'><a target=""_blank"" href='../../forms/doc/doc_documento.aspx?id=" & dtrDocumentos("id_documento") & "'>" & HttpUtility.HtmlEncode(dtrDocumentos("doc_documento_prefijo")) & " - " & dtrDocumentos("doc_documento_documento_numero") & "</a></td>" & _
+                                                                "<td style='width:200px;'>" & HttpUtility.HtmlEncode(dtrDocumentos("estado")) & "</td>" & _
                                                                 "<td>" & fechaEstado & "</td>" & _
-                                                                 "<td onkeypress=""return pulsaNumero(event,this.id,true,false,'" & System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"" style='width:200px;'>" & precioCatalogo & "</td><td style='width:200px;'>" & nombreCliente & "</td></tr>"
+                                                                 "<td onkeypress=""return pulsaNumero(event,this.id,true,false,'" & System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"" style='width:200px;'>" & precioCatalogo & "</td><td style='width:200px;'>" & HttpUtility.HtmlEncode(nombreCliente) & "</td></tr>"
                                 End If
                             End If
                         End If
@@ -238,6 +238,7 @@ Partial Public Class controles_gas_pop_documentoCatalogos
             Dim p_str_error2 As String = ""
             Dim a_doc_itemDocumento2 As New capadatos.samm_datos.doc_itemDocumento(samm_web.web.f_int_usuarioActual)
             p_str_error2 = samm_logica.Documento.f_str_guardarItemDocumento(a_doc_itemDocumento2, True, samm_web.web.f_str_licencia(True), samm_web.web.f_str_empresaActual("doc_itemdocumento"), samm_web.web.f_int_usuarioActual, True, 0, "")
+            lblMensaje.Text = error2 & ": " & p_str_error2
         End If
     End Sub
 
@@ -357,11 +358,10 @@ Partial Public Class controles_gas_pop_documentoCatalogos
 
                     .a_bol_esUrgente = p_doc_subtipoDocumento.a_bol_valUrgente
                     'guardar
-                    p_str_error = samm_logica.Documento.f_str_guardarItemDocumento(p_doc_itemDocumento, True, samm_web.web.f_str_licencia(True), samm_web.web.f_str_empresaActual("doc_itemdocumento"), samm_web.web.f_int_usuarioActual, True, 0, "")
+                    p_str_error &= samm_logica.Documento.f_str_guardarItemDocumento(p_doc_itemDocumento, True, samm_web.web.f_str_licencia(True), samm_web.web.f_str_empresaActual("doc_itemdocumento"), samm_web.web.f_int_usuarioActual, True, 0, "")
                 End With
             End If
         Next
-        MyBase.OnAceptar(New System.Web.UI.WebControls.CommandEventArgs("itemDocumento", ""))
         Return p_str_error
     End Function
 
@@ -474,11 +474,10 @@ Partial Public Class controles_gas_pop_documentoCatalogos
 
                     .a_bol_esUrgente = p_doc_subtipoDocumento.a_bol_valUrgente
                     'guardar
-                    p_str_error = samm_logica.Documento.f_str_guardarItemDocumento(p_doc_itemDocumento, True, samm_web.web.f_str_licencia(True), samm_web.web.f_str_empresaActual("doc_itemdocumento"), samm_web.web.f_int_usuarioActual, True, 0, "")
+                    p_str_error &= samm_logica.Documento.f_str_guardarItemDocumento(p_doc_itemDocumento, True, samm_web.web.f_str_licencia(True), samm_web.web.f_str_empresaActual("doc_itemdocumento"), samm_web.web.f_int_usuarioActual, True, 0, "")
                 End With
             End If
         Next
-        MyBase.OnAceptar(New System.Web.UI.WebControls.CommandEventArgs("itemDocumento", ""))
         Return p_str_error
     End Function
 End Class

@@ -115,8 +115,8 @@ Partial Class controles_doc_inc_detalle
         Dim lbl_uso_datos As Label
         Dim lbl_documentoOrigen As Label
 
-        ' The order of this column list matters, because s_estructuraItemDocumento formats every
-        ' column from the ninth onward as currency.
+        ' The order of this column list matters, because s_estructuraItemDocumento formats as
+        ' currency the columns from totalPlaneado (the eleventh) up to the last three.
         Dim m_dtt_items = capadatos.samm_datos.doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & a_int_idRegistro, "id,cat_catalogo_codigoInventario", "id,doc_incoterm_incoterm,cat_catalogo_catalogo_codigo,id_catalogo,id_itemDocumento_superior,cat_catalogo_codigoInventario,itemDocumento,detalle,cantidadPlaneado,cantidadEjecutado,totalPlaneado,totalEjecutado,costoPlaneado,costoEjecutado,IVAplaneado, dtoplaneado, VALORUNITARIOplaneado, SUBTOTALplaneado, COSTOejecutado, subtotalPlaneado,subtotalEjecutado,dtoPlaneado ,dtoEjecutado,ivaPlaneado,ivaEjecutado,doc_itemDocumento_padre_id_documento,id_documento,cantAuxiliar", web.f_str_empresaActual("doc_itemdocumento"))
 
         ' Every column is String so that formatted amounts and indented text can be stored.
@@ -146,7 +146,7 @@ Partial Class controles_doc_inc_detalle
                     Dim obj_documento As capadatos.samm_datos.doc_documento = New capadatos.samm_datos.doc_documento(CInt(fila.Item("doc_itemDocumento_padre_id_documento")), web.f_int_usuarioActual())
                     If obj_documento.a_int_id_tipodocumento() > 0 Then
                         Dim obj_tipoDocumento As capadatos.samm_datos.doc_tipoDocumento = New capadatos.samm_datos.doc_tipoDocumento(obj_documento.a_int_id_tipodocumento, -1)
-                        t_str_docOrigen &= "<a href=""../../forms/doc/" + obj_tipoDocumento.a_str_tipoDocumento_codigo + ".aspx?id=" & obj_documento.a_int_id & """ target=""_blank"">" & New capadatos.samm_datos.doc_documento(obj_documento.a_int_id, -1).a_str_prefijo & " - " & New capadatos.samm_datos.doc_documento(obj_documento.a_int_id, -1).a_int_documento_numero & "</a><br />"
+                        t_str_docOrigen &= "<a href=""../../forms/doc/" + obj_tipoDocumento.a_str_tipoDocumento_codigo + ".aspx?id=" & obj_documento.a_int_id & """ target=""_blank"">" & HttpUtility.HtmlEncode(New capadatos.samm_datos.doc_documento(obj_documento.a_int_id, -1).a_str_prefijo) & " - " & New capadatos.samm_datos.doc_documento(obj_documento.a_int_id, -1).a_int_documento_numero & "</a><br />"
                     End If
 
                 End If
@@ -161,7 +161,7 @@ Partial Class controles_doc_inc_detalle
                         Dim t_obj_documento As capadatos.samm_datos.doc_documento = New capadatos.samm_datos.doc_documento(docSugerido, web.f_int_usuarioActual())
                         If t_obj_documento.a_int_id_tipodocumento() > 0 Then
                             Dim obj_tipoDocumento As capadatos.samm_datos.doc_tipoDocumento = New capadatos.samm_datos.doc_tipoDocumento(t_obj_documento.a_int_id_tipodocumento, -1)
-                            t_str_docSugerido &= "<a href=""../../forms/doc/" + obj_tipoDocumento.a_str_tipoDocumento_codigo + ".aspx?id=" & t_obj_documento.a_int_id & """ target=""_blank"">" & t_obj_documento.a_str_prefijo & " - " & t_obj_documento.a_int_documento_numero & "</a><br />"
+                            t_str_docSugerido &= "<a href=""../../forms/doc/" + obj_tipoDocumento.a_str_tipoDocumento_codigo + ".aspx?id=" & t_obj_documento.a_int_id & """ target=""_blank"">" & HttpUtility.HtmlEncode(t_obj_documento.a_str_prefijo) & " - " & t_obj_documento.a_int_documento_numero & "</a><br />"
                         End If
                     End If
                 End If
@@ -362,10 +362,11 @@ Partial Class controles_doc_inc_detalle
             Dim intCamposFormatear As Integer = 0
 
             For Each m_dataColumn As DataColumn In m_dtt_tablaIntermedia.Columns
-                ' Every column from the ninth onward (index 8 and up) goes through currency
-                ' formatting. The column order of the query result therefore decides which fields
-                ' appear as money, and a column inserted earlier moves that boundary.
-                If intCamposFormatear >= 8 Then
+                ' The amounts, from the eleventh column (index 10, totalPlaneado) up to the last
+                ' three, go through currency formatting; the two quantities before them and the
+                ' parent document, document and auxiliary quantity after them do not. The column
+                ' order of the query result therefore decides which fields appear as money.
+                If intCamposFormatear >= 10 AndAlso intCamposFormatear < m_dtt_tablaIntermedia.Columns.Count - 3 Then
                     m_dtt_nuevaColumna(m_dataColumn.ColumnName) = f_str_AgregarformatoMoneda(m_dtw_fila(m_dataColumn.ColumnName), intDecimales)
                 Else
                     m_dtt_nuevaColumna(m_dataColumn.ColumnName) = m_dtw_fila(m_dataColumn.ColumnName)

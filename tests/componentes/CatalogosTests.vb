@@ -5,7 +5,8 @@ Public Class CatalogosTests
     ''' <summary>
     ''' A sale (type 9) in euros whose subtype reads work orders and quotations (which the tests' role may
     ''' not read), for a customer and a supplier. cats(0), Motor (200), has an earlier work order OT - 51
-    ''' and quotation COT - 53 for the customer; cats(1), Filtro (50), is in the
+    ''' (equipment "Bomba A&amp;B") and quotation COT - 53 for the customer; cats(1), Filtro (50), whose
+    ''' item in OT - 51 was removed (inactive), is in the
     ''' supplier's purchase price list with 10% off; cats(2), Correa (30), has neither. All pay 19% tax.
     ''' </summary>
     Private Shared Function Documento() As Integer
@@ -18,8 +19,9 @@ Public Class CatalogosTests
         Dim moneda As Integer = Ins("gen_moneda", "moneda,abreviatura", "Euro", "EUR")
         Dim iva As Integer = Ins("gen_impuesto", "impuesto,valor", "IVA", 19.0)
         cats = {Ins("cat_catalogo", "catalogo,precioventa,id_impuesto", "Motor", 200.0, iva), Ins("cat_catalogo", "catalogo,precioventa,id_impuesto", "Filtro", 50.0, iva), Ins("cat_catalogo", "catalogo,precioventa,id_impuesto", "Correa", 30.0, iva)}
-        Dim ot As Integer = Ins("doc_documento", "id_tipodocumento,id_subtipodocumento,id_tercero_cliente,prefijo,documento_numero", 2, subOt, cliente, "OT", 51)
+        Dim ot As Integer = Ins("doc_documento", "id_tipodocumento,id_subtipodocumento,id_tercero_cliente,id_equipo,prefijo,documento_numero", 2, subOt, cliente, Ins("equ_equipo", "equipo", "Bomba A&B"), "OT", 51)
         Ins("doc_itemdocumento", "id_documento,id_catalogo,itemdocumento,valorunitarioplaneado", ot, cats(0), "Motor", 180.0)
+        Ins("doc_itemdocumento", "id_documento,id_catalogo,itemdocumento,active", ot, cats(1), "Filtro", 0)
         Dim subCot As Integer = Ins("doc_subtipodocumento", "subtipodocumento,id_tipodocumento", "cot", 3)
         Ins("doc_subtipolectura", "id_subtipodocumento,id_subtipodocumento_origen", subVenta, subCot)
         Ins("doc_itemdocumento", "id_documento,id_catalogo,itemdocumento", Ins("doc_documento", "id_tipodocumento,id_subtipodocumento,id_tercero_cliente,prefijo,documento_numero", 3, subCot, cliente, "COT", 53), cats(0), "Motor")
@@ -46,7 +48,8 @@ Public Class CatalogosTests
     <Fact> Public Sub Trabajo20_ListaLosCatalogosConLosDocumentosAnterioresDelCliente()
         Dim d As Integer = Documento()
         Dim html As String = Usuario("itemDocumento::2").Leer("/forms/doc/catalogos.aspx?c=" & cats(0) & "," & cats(1) & "&d=" & d)
-        Assert.Contains(">OT - 51</a>", html)
+        Assert.Single(Regex.Matches(html, ">OT - 51</a>"))
+        Assert.Contains(">Bomba A&amp;B<", html)
         Assert.DoesNotContain("COT - 53", html)
         Assert.Contains(">Filtro<", html)
         Assert.Equal("", Items(d))

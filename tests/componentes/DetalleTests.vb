@@ -55,6 +55,8 @@ Public Class DetalleTests
         Assert.Matches("lbl_TOTTotalPlaneado[^>]*>EUR 1[,.]?234[.,]50<", html)
         Assert.Matches("lbl_TOTcostoPlaneado[^>]*>EUR 800[.,]25<", html)
         Assert.Matches("<td>EUR 100[.,]00</td>", Fila(html, "Motor"))
+        ' quantities are not money
+        Assert.Contains("<td>2</td>", Fila(html, "Motor"))
     End Sub
 
     <Fact> Public Sub SinVerCostoNiVerValoresSeOcultanSusCasillas()
