@@ -464,10 +464,10 @@ namespace samm_web {
 			// or non-numeric role fails here before any rights check.
 			loc_seg.s_setPermisos(Microsoft.VisualBasic.CompilerServices.Conversions.ToInteger(web.f_str_rolActual()));
 
-			string[] loc_partesUrl = Request.RawUrl.Split('/');
-			// Takes the last URL segment and keeps what comes before ".aspx". For example,
-			// "/modulos/gen/forms/maestros.aspx?x=1" gives "maestros". The split is
-			// case-sensitive, so "MAESTROS.ASPX" is passed whole.
+			string[] loc_partesUrl = Request.Path.Split('/');
+			// Takes the last segment of the path, without the query string, and keeps what comes
+			// before ".aspx". For example, "/modulos/gen/forms/maestros.aspx?x=a/b" gives "maestros".
+			// The split is case-sensitive, so "MAESTROS.ASPX" is passed whole.
 			f_bol_permisosASPX = loc_seg.f_bol_permisosASPX(Microsoft.VisualBasic.Strings.Split(loc_partesUrl[loc_partesUrl.Length - 1], ".aspx", -1, Microsoft.VisualBasic.CompareMethod.Binary)[0]
 			, web.f_str_empresaActual("gui_funcionalidad"));
 			// Two checks must both pass: rights on the page named in the URL, then rights on
