@@ -33,8 +33,7 @@ Namespace UNO
             '-----------------------------------------------
             Dim v_int_tabla As Integer = 0
             Dim v_arch As IO.StreamWriter
-            Dim v_str_tipoDato As String
-            Dim v_dtv_todasLasTablas As New DataView
+            Dim v_str_dato As String
             Dim v_dtv_todosLasTablas As New DataView
             Dim v_str_tablaReplica As String
             v_str_tablaReplica = p_dtr_configuracionSinc.Item("TablaReplica")
@@ -54,9 +53,9 @@ Namespace UNO
                             Dim i As Integer = 0
                             For i = 0 To v_dtv_todosLasTablas.Count - 1
                                 If v_dtv_todosLasTablas(i).Item("orden") <> 0 Then
-                                    v_str_tipoDato = f_str_buscarDato(v_dtv_todosLasTablas(i)("campoReplica"), IIf(v_int_id_tablaPadre = v_dtv_todosLasTablas(i)("id_tabla"), True, False), p_dts_datos, v_dtr_datos)
-                                    v_str_tipoDato = f_str_(v_str_tipoDato, v_dtv_todosLasTablas(i)("tipoDato"), v_dtv_todosLasTablas(i)("longitud"), v_dtv_todosLasTablas(i)("longitudDecimal"))
-                                    v_arch.Write(v_str_tipoDato)
+                                    v_str_dato = f_str_buscarDato(v_dtv_todosLasTablas(i)("campoReplica"), IIf(v_int_id_tablaPadre = v_dtv_todosLasTablas(i)("id_tabla"), True, False), p_dts_datos, v_dtr_datos)
+                                    v_str_dato = f_str_formatoAnchoFijo(v_str_dato, v_dtv_todosLasTablas(i)("tipoDato"), v_dtv_todosLasTablas(i)("longitud"), v_dtv_todosLasTablas(i)("longitudDecimal"))
+                                    v_arch.Write(v_str_dato)
                                 End If
                             Next
                             v_arch.WriteLine("")
@@ -140,7 +139,7 @@ Namespace UNO
                             ElseIf p_str_extension.Contains("RM") Then
                                 v_str_nombre = v_dtr_datos(v_dtc_columna.ColumnName) & "RASAMM0"
                             End If
-                            v_str_nombre = f_str_(v_str_nombre, 0, 8, 0)
+                            v_str_nombre = f_str_formatoAnchoFijo(v_str_nombre, 0, 8, 0)
                             Return v_str_nombre
                         End If
                     Next
@@ -149,10 +148,10 @@ Namespace UNO
             Return v_str_nombre
         End Function
 
-        Private Function f_str_(ByVal p_str_dato As String, _
-                                ByVal p_int_tipoDato As Integer, _
-                                ByVal p_int_long As Integer, _
-                                ByVal p_int_longDecimal As Integer) As String
+        Private Function f_str_formatoAnchoFijo(ByVal p_str_dato As String, _
+                                                ByVal p_int_tipoDato As Integer, _
+                                                ByVal p_int_long As Integer, _
+                                                ByVal p_int_longDecimal As Integer) As String
             Dim v_int_longDato As Integer
             Dim v_str_resultado As String = ""
             v_int_longDato = p_str_dato.Length
@@ -322,7 +321,7 @@ Namespace UNO
             With v_obj_catalogoEquipo
                 .a_str_catalogo = p_str_descripcionModelo
                 .a_str_catalogo_equipo = p_str_descripcionModelo
-                .a_int_id_subTipoCatalogo = 1
+                .a_int_id_subTipoCatalogo = enu_subTipoCatalogo.Equipo
                 .a_int_id_familia = f_int_familia(p_str_refFamilia)
                 .a_str_catalogo_codigo = p_str_refModelo
                 .a_str_codigoInventario = p_str_refModelo
@@ -456,7 +455,7 @@ Namespace UNO
                         .a_int_id_impuesto = 0
                         .a_int_id_familia = f_int_familia(v_dtr_datos("PGPCA4").ToString.Trim)
                         .a_int_id_marca = 0
-                        .a_int_id_subTipoCatalogo = 3
+                        .a_int_id_subTipoCatalogo = enu_subTipoCatalogo.Repuesto
                         .a_str_codigoInventario = v_dtr_datos("PGPRDC")
                         .a_str_catalogo_codigo = .a_str_codigoInventario
                         .a_str_catalogo_repuesto = v_dtr_datos("PGDESC")
