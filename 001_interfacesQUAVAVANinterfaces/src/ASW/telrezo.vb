@@ -263,7 +263,7 @@ Namespace ASW
 
         ''' <summary>
         ''' Only codes missing from cat_catalogo are inserted. PGFICC "Y" creates an activity
-        ''' (subtype 5, family from PGPCA4). Anything else creates a spare part (family PGPCA6,
+        ''' (subtype Actividad, family from PGPCA4). Anything else creates a spare part (family PGPCA6,
         ''' brand PGPCA3). An unknown family or brand code yields id 0.
         ''' </summary>
         Public Function f_bln_traerRepuestos(ByVal p_str_query As String, ByVal p_strV_parametros() As String, ByVal p_str_eidActual As String, ByVal p_str_eidCatalogo As String, ByVal p_str_eidConfig As String, ByVal p_str_uid As String) As Boolean
@@ -282,7 +282,7 @@ Namespace ASW
                             .a_dbl_precioVenta = fila("PSASP1")
                             .a_int_id_impuesto = 0
                             .a_int_id_familia = int_ExisteCodigo(fila("PGPCA4").ToString.Trim, "gen_familia")
-                            .a_int_id_subTipoCatalogo = 5
+                            .a_int_id_subTipoCatalogo = enu_subTipoCatalogo.Actividad
                             .a_str_codigoInventario = fila("PGPRDC")
                             .a_str_catalogo_codigo = .a_str_codigoInventario
                             .a_str_catalogo_actividad = fila("PGDESC")
@@ -585,10 +585,10 @@ Namespace ASW
                     cont = cont - 1
                 Else
                     p_tabla.Rows(cont)("OLLIN6") = p_tabla.Rows(cont)("OLLIN6") * 10
-                    p_tabla.Rows(cont)("OLSALP") = CType(p_tabla.Rows(cont)("OLSALP").ToString.Replace(",", "."), String)
-                    p_tabla.Rows(cont)("OLDCPR") = CType(p_tabla.Rows(cont)("OLDCPR").ToString.Replace(",", "."), String)
-                    p_tabla.Rows(cont)("OLCOSP") = CType(p_tabla.Rows(cont)("OLCOSP").ToString.Replace(",", "."), String)
-                    p_tabla.Rows(cont)("OLQT15") = CType(p_tabla.Rows(cont)("OLQT15").ToString.Replace(",", "."), String)
+                    p_tabla.Rows(cont)("OLSALP") = p_tabla.Rows(cont)("OLSALP").ToString.Replace(",", ".")
+                    p_tabla.Rows(cont)("OLDCPR") = p_tabla.Rows(cont)("OLDCPR").ToString.Replace(",", ".")
+                    p_tabla.Rows(cont)("OLCOSP") = p_tabla.Rows(cont)("OLCOSP").ToString.Replace(",", ".")
+                    p_tabla.Rows(cont)("OLQT15") = p_tabla.Rows(cont)("OLQT15").ToString.Replace(",", ".")
                 End If
                 cont = cont + 1
             Next
