@@ -85,9 +85,8 @@ Public Class cylanix
 
         ' The single-table path needs exactly one table in each dataset. It sends only when that
         ' table holds exactly one row. With more rows nothing is sent.
-        Dim int_aux As Integer = IIf(p_dts_datos.Tables.Count = 1 AndAlso p_dts_tipoDatos.Tables.Count = 1, 1, 0)
         Dim str_nombreTabla As String
-        If int_aux <> 0 Then
+        If p_dts_datos.Tables.Count = 1 AndAlso p_dts_tipoDatos.Tables.Count = 1 Then
             'En caso de ser un envio sencillo, se construye el dataset sencillo
             If p_dts_datos.Tables(0).Rows.Count = 1 Then
                 hsh_resultados = m_obj_sincronizacionZennebex.ElaborarDatasetSencillo(IIf(p_enu = enu_tipoEnvio.insercion, SincronizacionHeinsohn.enu_tipoSincronizacion.Add, SincronizacionHeinsohn.enu_tipoSincronizacion.Update), _
@@ -232,30 +231,14 @@ Public Class cylanix
             Else
                 If p_str_tablaSamm.StartsWith("doc_documento") Then
                     If p_str_tablaSamm = "doc_documento.traslado" Then
-                        Dim idEstado As Integer = samm_logica.Documento.f_int_estadoDocumento("CER", obj_documento.a_int_id_tipodocumento, str_tipoDocumento)
-                        Dim accionPermiso As String = str_tipoDocumento
-                        Dim UID_TRASLADO As String = obj_documento.f_str_getUid
-                        Dim item As Integer = 0
-                        Dim tipodestino As String = str_tipoDocumento
-                        Dim iddestino As String = str_tipoDocumento
-                        Dim descripcion As String = "#Cierre de traslado por envío a SAP: " & Me.m_str_resultadoEnvioDatos.Split("|")(0)
-                        Dim fechaHora As DateTime
-                        obj_logicaDocumento.f_str_cambiarEstadoDocumento(obj_documento, idEstado, accionPermiso, UID_TRASLADO, item, tipodestino, iddestino, descripcion, fechaHora, True, Nothing, Nothing, Nothing)
+                        obj_logicaDocumento.f_str_cambiarEstadoDocumento(obj_documento, samm_logica.Documento.f_int_estadoDocumento("CER", obj_documento.a_int_id_tipodocumento, str_tipoDocumento), str_tipoDocumento, obj_documento.f_str_getUid, 0, str_tipoDocumento, str_tipoDocumento, "#Cierre de traslado por envío a SAP: " & Me.m_str_resultadoEnvioDatos.Split("|")(0), Nothing, True, Nothing, Nothing, Nothing)
 
                         ' The first part, SAP's document entry, becomes an Integer here. A
                         ' non-numeric reply throws before any costs are added.
                         Me.s_asignarCostos(Me.m_str_resultadoEnvioDatos.Split("|")(0), obj_documento.a_int_id)
                     End If
                     If p_str_tablaSamm = "doc_documento.cotizacion" Then
-                        Dim idEstado As Integer = samm_logica.Documento.f_int_estadoDocumento("APR", obj_documento.a_int_id_tipodocumento, str_tipoDocumento)
-                        Dim accionPermiso As String = str_tipoDocumento
-                        Dim UID_TRASLADO As String = obj_documento.f_str_getUid
-                        Dim item As Integer = 0
-                        Dim tipodestino As String = str_tipoDocumento
-                        Dim iddestino As String = str_tipoDocumento
-                        Dim descripcion As String = "#Envío de orden a SAP: " & Me.m_str_resultadoEnvioDatos.Split("|")(0)
-                        Dim fechaHora As DateTime
-                        obj_logicaDocumento.f_str_cambiarEstadoDocumento(obj_documento, idEstado, accionPermiso, UID_TRASLADO, item, tipodestino, iddestino, descripcion, fechaHora, True, Nothing, Nothing, Nothing)
+                        obj_logicaDocumento.f_str_cambiarEstadoDocumento(obj_documento, samm_logica.Documento.f_int_estadoDocumento("APR", obj_documento.a_int_id_tipodocumento, str_tipoDocumento), str_tipoDocumento, obj_documento.f_str_getUid, 0, str_tipoDocumento, str_tipoDocumento, "#Envío de orden a SAP: " & Me.m_str_resultadoEnvioDatos.Split("|")(0), Nothing, True, Nothing, Nothing, Nothing)
                     End If
 
                     ' Every doc_documento table stores SAP's first reply part as the document
