@@ -179,8 +179,8 @@ Public Class SincronizacionHeinsohn
             '''/// Validacion de tipo de datos
             '''/// En caso de que venga un dato no correspondiente al manejador (ej. fecha en N-14 del sistema origen)
             '''/// Para que pueda tomar los dato al manejador deseado (String, Int32, etc)
-            If p_dtrV_tipo(0).Item("tipodato") = 2 Then 'Los tipo DateTime vienen en formato N14
-                If CType(p_str_valor.ToString, String).Length = 14 Then
+            If p_dtrV_tipo(0).Item("tipodato") = samm_logica.enu_tiposDato.fecha Then 'Los tipo DateTime vienen en formato N14
+                If p_str_valor.ToString.Length = 14 Then
                     ' Reads the 14 digits as year, month, day, hour, minute and second. A part
                     ' that does not convert to a valid date component throws.
                     Dim l_datetiempo As DateTime = New DateTime(p_str_valor.ToString.Substring(0, 4), p_str_valor.ToString.Substring(4, 2), p_str_valor.ToString.Substring(6, 2), _
@@ -188,7 +188,7 @@ Public Class SincronizacionHeinsohn
                     ' The time part is dropped, so a YYYYMMDDhhmmss value becomes YYYY-MM-DD.
                     l_str_retorno = Format(l_datetiempo, "yyyy-MM-dd")
                 End If
-            ElseIf p_dtrV_tipo(0).Item("tipodato") = 0 Then 'Los tipo String deben venir con la longitud del manejador
+            ElseIf p_dtrV_tipo(0).Item("tipodato") = samm_logica.enu_tiposDato.cadena Then 'Los tipo String deben venir con la longitud del manejador
 
                 ' Text longer than longitud is cut to that many characters, e.g. longitud 5 turns
                 ' "ABCDEFG" into "ABCDE". Shorter text is sent as it is.
