@@ -46,20 +46,20 @@ Public Class Lanvemex
     Private Function str_seleccionarArchivoExportacion(ByVal p_str_extension As String, ByVal p_str_nombre As String, ByVal p_str_subcarpeta As String) As String
         Dim fs_archivo As FileStream
 
-        Dim p_str_dir As String
-        Dim p_str_file As String
+        Dim str_carpeta As String
+        Dim str_archivo As String
         ' No separator is added before the subfolder, so the folder setting must end with a
         ' separator.
-        p_str_dir = New AppSettingsReader().GetValue("carpetaArchivos", GetType(String)) & p_str_subcarpeta
-        p_str_file = New AppSettingsReader().GetValue("carpetaArchivos", GetType(String)) & p_str_subcarpeta & "/" & p_str_nombre & "." & p_str_extension
-        If Not My.Computer.FileSystem.DirectoryExists(p_str_dir) Then
-            My.Computer.FileSystem.CreateDirectory(p_str_dir)
+        str_carpeta = New AppSettingsReader().GetValue("carpetaArchivos", GetType(String)) & p_str_subcarpeta
+        str_archivo = New AppSettingsReader().GetValue("carpetaArchivos", GetType(String)) & p_str_subcarpeta & "/" & p_str_nombre & "." & p_str_extension
+        If Not My.Computer.FileSystem.DirectoryExists(str_carpeta) Then
+            My.Computer.FileSystem.CreateDirectory(str_carpeta)
         End If
         ' File.Create empties any existing file, so the later append always starts from an empty
         ' file and replaces earlier exports.
-        fs_archivo = File.Create(p_str_file)
+        fs_archivo = File.Create(str_archivo)
         fs_archivo.Close()
-        Return p_str_file
+        Return str_archivo
     End Function
 
     Private Function f_str_nombreArchivo(ByRef p_dtt_Datos As System.Data.DataTable) As String
