@@ -268,9 +268,9 @@ Partial Class controles_doc_inc_detalle
             chbValores.Items(6).Attributes.Add("style", "display:none")
             chbValores.Items(7).Attributes.Add("style", "display:none")
         End If
-        Dim cantidadMostrar = New capadatos.samm_datos.doc_documento(Me.a_int_idRegistro, web.f_int_usuarioActual()).a_int_id_tipodocumento
-        ' Only document type 2 keeps item 17.
-        If cantidadMostrar <> 2 Then
+        Dim int_tipoDocumento = New capadatos.samm_datos.doc_documento(Me.a_int_idRegistro, web.f_int_usuarioActual()).a_int_id_tipodocumento
+        ' Only work orders keep item 17.
+        If int_tipoDocumento <> samm_logica.enu_tipoDocumento.ordenTrabajo Then
             listaItemsDescartar.Add(17)
         End If
 
@@ -350,7 +350,7 @@ Partial Class controles_doc_inc_detalle
 
 
     Private Sub s_estructuraItemDocumento(ByVal p_dtt_items As DataTable, ByVal p_int_idSuperior As Integer, ByVal p_str_tab As String)
-        Dim m_dtt_nuevaColumna As DataRow
+        Dim dtr_nuevaFila As DataRow
         '------------------------------
         'Hacer una tabla intermedia para concatenar el item con la cantidad de espacios correspondiente al nivel que tiene el mismo.
         Dim m_dvw_filtro As New DataView(p_dtt_items, "id_itemDocumento_superior=" & p_int_idSuperior, "", DataViewRowState.CurrentRows)
@@ -358,7 +358,7 @@ Partial Class controles_doc_inc_detalle
         '------------------------------
         Dim intDecimales As Integer = Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.CurrencyDecimalDigits()
         For Each m_dtw_fila As DataRow In m_dtt_tablaIntermedia.Rows
-            m_dtt_nuevaColumna = m_dtt_tableFinal.NewRow
+            dtr_nuevaFila = m_dtt_tableFinal.NewRow
             Dim intCamposFormatear As Integer = 0
 
             For Each m_dataColumn As DataColumn In m_dtt_tablaIntermedia.Columns
@@ -367,14 +367,14 @@ Partial Class controles_doc_inc_detalle
                 ' parent document, document and auxiliary quantity after them do not. The column
                 ' order of the query result therefore decides which fields appear as money.
                 If intCamposFormatear >= 10 AndAlso intCamposFormatear < m_dtt_tablaIntermedia.Columns.Count - 3 Then
-                    m_dtt_nuevaColumna(m_dataColumn.ColumnName) = f_str_AgregarformatoMoneda(m_dtw_fila(m_dataColumn.ColumnName), intDecimales)
+                    dtr_nuevaFila(m_dataColumn.ColumnName) = f_str_AgregarformatoMoneda(m_dtw_fila(m_dataColumn.ColumnName), intDecimales)
                 Else
-                    m_dtt_nuevaColumna(m_dataColumn.ColumnName) = m_dtw_fila(m_dataColumn.ColumnName)
+                    dtr_nuevaFila(m_dataColumn.ColumnName) = m_dtw_fila(m_dataColumn.ColumnName)
                 End If
                 intCamposFormatear += 1
             Next
-            m_dtt_nuevaColumna.Item("itemDocumento") = p_str_tab & m_dtt_nuevaColumna.Item("itemDocumento")
-            m_dtt_tableFinal.Rows.Add(m_dtt_nuevaColumna)
+            dtr_nuevaFila.Item("itemDocumento") = p_str_tab & dtr_nuevaFila.Item("itemDocumento")
+            m_dtt_tableFinal.Rows.Add(dtr_nuevaFila)
             ' Each level adds three spaces, so a third-level item gets six spaces before its text.
             s_estructuraItemDocumento(p_dtt_items, CInt(m_dtw_fila("id")), p_str_tab & samm_logica.Miscelanea.f_str_espacios(3))
         Next
@@ -387,16 +387,14 @@ Partial Class controles_doc_inc_detalle
     ''' <remarks></remarks>
     Protected Sub grd_items_DataBound(ByVal sender As Object, ByVal e As System.EventArgs) Handles grd_items.DataBound
         Dim adj_temp As samm_controles.adjunto
-        Dim lint_ids As Integer = 0
         'Recorre cada item dibujando los adjuntos del mismo
-        Dim obj_itemCondo As capadatos.samm_datos.doc_itemDocumento = Nothing
+        Dim obj_item As capadatos.samm_datos.doc_itemDocumento = Nothing
         For Each row As GridViewRow In grd_items.Rows
             ' The lbl_id text must parse as an integer item id, or CType throws.
-            obj_itemCondo = New capadatos.samm_datos.doc_itemDocumento(CType(CType(row.FindControl("lbl_id"), Label).Text, Integer), -1)
-            lint_ids = obj_itemCondo.a_int_id
+            obj_item = New capadatos.samm_datos.doc_itemDocumento(CType(CType(row.FindControl("lbl_id"), Label).Text, Integer), -1)
             adj_temp = CType(row.FindControl("adjuntos"), samm_controles.adjunto)
             adj_temp.str_nombre_tabla = "doc_itemDocumento"
-            adj_temp.int_id_documento = lint_ids
+            adj_temp.int_id_documento = obj_item.a_int_id
             adj_temp.str_tabla = "doc_itemDocumento"
             adj_temp.s_enlazar(Me.a_int_idRegistro)
         Next
