@@ -177,11 +177,10 @@ Partial Public Class controles_gas_pop_documentoCatalogos
                                     Dim dtrdocumento As DataRow = dttDocumento.Rows(dttDocumento.Rows.Count - 1)
                                     Dim idDocumento As Integer = dtrdocumento("id_subtipoDocumento")
                                     Dim nombreCliente As String = ""
-                                    If p_int_idTipoDocumento = 7 Then
+                                    If p_int_idTipoDocumento = samm_logica.enu_tipoDocumento.compra Then
                                         nombreCliente = New capadatos.samm_datos.ter_tercero(New capadatos.samm_datos.doc_documento(CInt(dtrDocumentos("id_documento")), -1).a_int_id_tercero_proveedor, -1).a_str_tercero
                                     Else
                                         Dim dttnombreEquipo As DataTable
-                                        dttnombreEquipo = Nothing
                                         dttnombreEquipo = capadatos.samm_datos.tablas.f_dtt_ejecutarcomando(" select (CASE  doc.id " & _
                                                             " When  ot.id then ot.equ_equipo_equipo" & _
                                                             " When  sol.id then sol.equ_equipo_equipo" & _
@@ -284,7 +283,7 @@ Partial Public Class controles_gas_pop_documentoCatalogos
                     .a_str_itemDocumento = p_cat_catalogo.a_str_catalogo
 
                     'cambio valor unitario por venta.
-                    If p_doc_documentoLector.a_int_id_tipodocumento = 9 Then
+                    If p_doc_documentoLector.a_int_id_tipodocumento = samm_logica.enu_tipoDocumento.venta Then
                         .a_dbl_valorUnitarioPlaneado = p_cat_catalogo.a_dbl_precioVenta
                         .a_dbl_porciva = (New capadatos.samm_datos.gen_impuesto(p_cat_catalogo.a_int_id_impuesto, -1)).a_dbl_valor
                     End If
@@ -292,7 +291,7 @@ Partial Public Class controles_gas_pop_documentoCatalogos
                     Dim verDescuento As String = ""
                     Dim p_dtt_catalogolistaprecios As DataTable = capadatos.samm_datos.cat_catalogo_listaPrecio.f_dttcat_catalogo_listaPrecios("id_listaPrecio = " & p_doc_itemDocumento.a_int_id_listaprecio & " and id_catalogo=" & p_doc_itemDocumento.a_int_id_catalogo, "", "", samm_web.web.f_str_empresaActual)
 
-                    If p_doc_documentoLector.a_int_id_tipodocumento = 7 Then
+                    If p_doc_documentoLector.a_int_id_tipodocumento = samm_logica.enu_tipoDocumento.compra Then
                         Dim p_ter_sucursalCompra As New capadatos.samm_datos.ter_sucursal(p_doc_documentoLector.a_int_id_tercero_cliente, samm_web.web.f_str_empresaActual)
                         Dim p_str_listasPrecio As String = samm_logica.Miscelanea.f_str_campoToComas(capadatos.samm_datos.ter_tercero_listaprecio.f_dttter_tercero_listaprecios("active=1 and id_tercero in (" & p_doc_documentoLector.a_int_id_tercero_cliente & ")", "", "", ""), "id_listaprecio", ",")
 
@@ -326,7 +325,7 @@ Partial Public Class controles_gas_pop_documentoCatalogos
                     End If
 
                     Dim verListaPrecio As String = ""
-                    If p_doc_documentoLector.a_int_id_tipodocumento = 7 Then
+                    If p_doc_documentoLector.a_int_id_tipodocumento = samm_logica.enu_tipoDocumento.compra Then
                         Dim p_ter_tercero As New capadatos.samm_datos.ter_tercero(p_doc_documentoLector.a_int_id_tercero_proveedor, samm_web.web.f_int_usuarioActual)
                         Dim p_str_listasPrecio As String = samm_logica.Miscelanea.f_str_campoToComas(capadatos.samm_datos.ter_tercero_listaprecio.f_dttter_tercero_listaprecios("active=1 and id_tercero in (" & p_ter_tercero.a_int_id & ")", "", "", ""), "id_listaprecio", ",")
 
@@ -400,14 +399,14 @@ Partial Public Class controles_gas_pop_documentoCatalogos
                     .a_int_id_itemDocumento_superior = f_int_itemSuperior()
                     .a_str_itemDocumento = p_cat_catalogo.a_str_catalogo
                     'cambio valor unitario por venta.
-                    If p_doc_documentoLector.a_int_id_tipodocumento = 9 Then
+                    If p_doc_documentoLector.a_int_id_tipodocumento = samm_logica.enu_tipoDocumento.venta Then
                         .a_dbl_valorUnitarioPlaneado = p_cat_catalogo.a_dbl_precioVenta
                         .a_dbl_porciva = (New capadatos.samm_datos.gen_impuesto(p_cat_catalogo.a_int_id_impuesto, -1)).a_dbl_valor
                     End If
                     Dim verDescuento As String = ""
                     Dim p_dtt_catalogolistaprecios As DataTable = capadatos.samm_datos.cat_catalogo_listaPrecio.f_dttcat_catalogo_listaPrecios("id_listaPrecio = " & p_doc_itemDocumento.a_int_id_listaprecio & " and id_catalogo=" & p_doc_itemDocumento.a_int_id_catalogo, "", "", samm_web.web.f_str_empresaActual)
 
-                    If p_doc_documentoLector.a_int_id_tipodocumento = 7 Then
+                    If p_doc_documentoLector.a_int_id_tipodocumento = samm_logica.enu_tipoDocumento.compra Then
                         Dim p_ter_sucursalCompra As New capadatos.samm_datos.ter_sucursal(p_doc_documentoLector.a_int_id_tercero_cliente, samm_web.web.f_str_empresaActual)
                         Dim p_str_listasPrecio As String = samm_logica.Miscelanea.f_str_campoToComas(capadatos.samm_datos.ter_tercero_listaprecio.f_dttter_tercero_listaprecios("active=1 and id_tercero in (" & p_doc_documentoLector.a_int_id_tercero_cliente & ")", "", "", ""), "id_listaprecio", ",")
 
@@ -441,7 +440,7 @@ Partial Public Class controles_gas_pop_documentoCatalogos
                     End If
 
                     Dim verListaPrecio As String = ""
-                    If p_doc_documentoLector.a_int_id_tipodocumento = 7 Then
+                    If p_doc_documentoLector.a_int_id_tipodocumento = samm_logica.enu_tipoDocumento.compra Then
                         Dim p_ter_tercero As New capadatos.samm_datos.ter_tercero(p_doc_documentoLector.a_int_id_tercero_proveedor, samm_web.web.f_int_usuarioActual)
                         Dim p_str_listasPrecio As String = samm_logica.Miscelanea.f_str_campoToComas(capadatos.samm_datos.ter_tercero_listaprecio.f_dttter_tercero_listaprecios("active=1 and id_tercero in (" & p_ter_tercero.a_int_id & ")", "", "", ""), "id_listaprecio", ",")
 

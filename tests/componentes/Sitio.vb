@@ -21,7 +21,7 @@ Public Module Sitio
         Return CInt(Sql("insert into " & tabla & " (eid," & columnas & ") values ('01'," & String.Join(",", parametros) & ") returning id", valores))
     End Function
 
-    ''' <summary>The document types the code names by number (2 work order, 3 quotation, 9 sale).</summary>
+    ''' <summary>The document types the code uses, by their ids (2 work order, 3 quotation, 9 sale).</summary>
     Public Sub Tipos()
         Sql("insert into doc_tipodocumento (id,eid,tipodocumento,tipodocumento_codigo,essalida) values (2,'01','Orden','doc_ot',false),(3,'01','Cotización','doc_cotizacion',true),(9,'01','Venta','doc_venta',true) on conflict (id) do nothing")
         Sql("select setval('doc_tipodocumento_id_seq', (select max(id) from doc_tipodocumento))")
