@@ -194,13 +194,13 @@ namespace samm_web {
         // The handler is removed from the old control before the new one is stored. Without this,
         // reassigning the field would leave the click wired to a stale control or attached twice.
         if ((_btn_guardarOtros != null)) {
-          ((System.Web.UI.WebControls.ImageButton)(_btn_guardarOtros)).Click -= new System.Web.UI.ImageClickEventHandler(this.btn_guardarOtros_Click);
+          _btn_guardarOtros.Click -= new System.Web.UI.ImageClickEventHandler(this.btn_guardarOtros_Click);
         }
         _btn_guardarOtros = value;
         // A null value only unhooks the handler, so the field can be cleared without a null
         // reference.
         if ((_btn_guardarOtros != null)) {
-          ((System.Web.UI.WebControls.ImageButton)(_btn_guardarOtros)).Click += new System.Web.UI.ImageClickEventHandler(this.btn_guardarOtros_Click);
+          _btn_guardarOtros.Click += new System.Web.UI.ImageClickEventHandler(this.btn_guardarOtros_Click);
         }
       }
     }
@@ -259,11 +259,11 @@ namespace samm_web {
         // Same unhook-then-hook order as the other buttons, so only the current mobile save button
         // raises btn_guardarMobile_Click.
         if ((_btn_guardarMobile != null)) {
-          ((System.Web.UI.WebControls.ImageButton)(_btn_guardarMobile)).Click -= new System.Web.UI.ImageClickEventHandler(this.btn_guardarMobile_Click);
+          _btn_guardarMobile.Click -= new System.Web.UI.ImageClickEventHandler(this.btn_guardarMobile_Click);
         }
         _btn_guardarMobile = value;
         if ((_btn_guardarMobile != null)) {
-          ((System.Web.UI.WebControls.ImageButton)(_btn_guardarMobile)).Click += new System.Web.UI.ImageClickEventHandler(this.btn_guardarMobile_Click);
+          _btn_guardarMobile.Click += new System.Web.UI.ImageClickEventHandler(this.btn_guardarMobile_Click);
         }
       }
     }
@@ -326,11 +326,11 @@ namespace samm_web {
         // Same unhook-then-hook order, so each click on the current rental button runs
         // btn_alquiler_Click exactly once.
         if ((_btn_alquiler != null)) {
-          ((System.Web.UI.WebControls.ImageButton)(_btn_alquiler)).Click -= new System.Web.UI.ImageClickEventHandler(this.btn_alquiler_Click);
+          _btn_alquiler.Click -= new System.Web.UI.ImageClickEventHandler(this.btn_alquiler_Click);
         }
         _btn_alquiler = value;
         if ((_btn_alquiler != null)) {
-          ((System.Web.UI.WebControls.ImageButton)(_btn_alquiler)).Click += new System.Web.UI.ImageClickEventHandler(this.btn_alquiler_Click);
+          _btn_alquiler.Click += new System.Web.UI.ImageClickEventHandler(this.btn_alquiler_Click);
         }
       }
     }
@@ -410,11 +410,11 @@ namespace samm_web {
         // Same unhook-then-hook order, so each click on the current parameters button runs
         // btn_guardarParametros_Click exactly once.
         if ((_btn_guardarParametros != null)) {
-          ((System.Web.UI.WebControls.ImageButton)(_btn_guardarParametros)).Click -= new System.Web.UI.ImageClickEventHandler(this.btn_guardarParametros_Click);
+          _btn_guardarParametros.Click -= new System.Web.UI.ImageClickEventHandler(this.btn_guardarParametros_Click);
         }
         _btn_guardarParametros = value;
         if ((_btn_guardarParametros != null)) {
-          ((System.Web.UI.WebControls.ImageButton)(_btn_guardarParametros)).Click += new System.Web.UI.ImageClickEventHandler(this.btn_guardarParametros_Click);
+          _btn_guardarParametros.Click += new System.Web.UI.ImageClickEventHandler(this.btn_guardarParametros_Click);
         }
       }
     }
@@ -458,7 +458,7 @@ namespace samm_web {
     /// before any load or click handler can act.
     /// </summary>
     protected void Page_Init(object sender, System.EventArgs e) {
-			bool f_bol_permisosASPX = false;
+			bool bol_permisosASPX = false;
       Seguridad loc_seg = new Seguridad();
 			// Conversions.ToInteger throws if the current role string is not numeric, so an empty
 			// or non-numeric role fails here before any rights check.
@@ -468,14 +468,14 @@ namespace samm_web {
 			// Takes the last segment of the path, without the query string, and keeps what comes
 			// before ".aspx". For example, "/modulos/gen/forms/maestros.aspx?x=a/b" gives "maestros".
 			// The split is case-sensitive, so "MAESTROS.ASPX" is passed whole.
-			f_bol_permisosASPX = loc_seg.f_bol_permisosASPX(Microsoft.VisualBasic.Strings.Split(loc_partesUrl[loc_partesUrl.Length - 1], ".aspx", -1, Microsoft.VisualBasic.CompareMethod.Binary)[0]
+			bol_permisosASPX = loc_seg.f_bol_permisosASPX(Microsoft.VisualBasic.Strings.Split(loc_partesUrl[loc_partesUrl.Length - 1], ".aspx", -1, Microsoft.VisualBasic.CompareMethod.Binary)[0]
 			, web.f_str_empresaActual("gui_funcionalidad"));
 			// Two checks must both pass: rights on the page named in the URL, then rights on
 			// "gen_config". Failing either one ends in the same redirect.
-			if (f_bol_permisosASPX) {
+			if (bol_permisosASPX) {
 				//GENERAL MAESTROS 
-				f_bol_permisosASPX = loc_seg.f_bol_permisosASPX("gen_config", web.f_str_empresaActual("gui_funcionalidad"));
-				if (! f_bol_permisosASPX) {
+				bol_permisosASPX = loc_seg.f_bol_permisosASPX("gen_config", web.f_str_empresaActual("gui_funcionalidad"));
+				if (! bol_permisosASPX) {
 					// On .NET Framework, Response.Redirect(url) ends the response by aborting the
 					// thread, so the header and tab setup below never run for a user without
 					// rights.
@@ -506,11 +506,11 @@ namespace samm_web {
         // Loads the general section, and the active tab is set to the same "gen" key so the shown
         // tab matches the bound data.
         s_enlazar("gen");
-        ((samm_controles.tabs)(this.Tabs)).a_str_tabActivo = "gen";
+        this.Tabs.a_str_tabActivo = "gen";
       }
       // Assigned on every request, postbacks included, because this reference is not kept between
       // requests and handlers that show messages need it.
-      this.popup = ((samm_controles.popup)(this.popup1));
+      this.popup = this.popup1;
     }
   }
 }
