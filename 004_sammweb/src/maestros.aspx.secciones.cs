@@ -8,7 +8,7 @@ using samm_logica;
 
 namespace samm_web {
   /// <summary>
-  /// The rest of the general-settings page: the controls its properties wrap, the tabs, and the
+  /// The general-settings page's sections: the controls its properties wrap, the tabs, and the
   /// four sections, each saved in gen_config under its tab's key as modulo and the control's name
   /// without its prefix as config (txt_correoPuerto -> "correoPuerto").
   /// </summary>
@@ -102,7 +102,7 @@ namespace samm_web {
     }
 
     private void s_crearTabs() {
-      samm_controles.tabs tbs = (samm_controles.tabs)(this.Tabs);
+      samm_controles.tabs tbs = this.Tabs;
       tbs.s_agregarTab("gen", "General");
       tbs.s_agregarTab("mobile", "Móvil");
       tbs.s_agregarTab("alquiler", "Alquiler");
@@ -126,7 +126,7 @@ namespace samm_web {
         p_str_modulo = "gen";
       }
       mvw_modulos.SetActiveView(dic_vistas[p_str_modulo]);
-      ((samm_controles.tabs)(this.Tabs)).a_str_tabActivo = p_str_modulo;
+      this.Tabs.a_str_tabActivo = p_str_modulo;
       if (p_str_modulo == "parametros") {
         s_llenarCampos(chb_camposEquipos, "equ_equipo");
         foreach (CheckBoxList chb in new CheckBoxList[] { chb_camposSolicitud, chb_camposOT, chb_camposOC, chb_camposSolFormn, chb_camposALQ }) {
