@@ -1,4 +1,4 @@
-''' <summary>Jobs 20 and 21: gas_pop_documentoCatalogos on its host page forms/doc/catalogos.aspx?c=&amp;d=.</summary>
+''' <summary>gas_pop_documentoCatalogos on its host page forms/doc/catalogos.aspx?c=&amp;d=.</summary>
 Public Class CatalogosTests
     Private Shared cats() As Integer
 
@@ -45,7 +45,7 @@ Public Class CatalogosTests
         nav.Enviar(ruta, html, "ctl_catalogos$bti_aceptar", filas.Select(Function(f) casillas(f + 1)).ToArray())
     End Sub
 
-    <Fact> Public Sub Trabajo20_ListaLosCatalogosConLosDocumentosAnterioresDelCliente()
+    <Fact> Public Sub ListaLosCatalogosConLosDocumentosAnterioresDelCliente()
         Dim d As Integer = Documento()
         Dim html As String = Usuario("itemDocumento::2").Leer("/forms/doc/catalogos.aspx?c=" & cats(0) & "," & cats(1) & "&d=" & d)
         Assert.Single(Regex.Matches(html, ">OT - 51</a>"))
@@ -55,13 +55,13 @@ Public Class CatalogosTests
         Assert.Equal("", Items(d))
     End Sub
 
-    <Fact> Public Sub Trabajo20_SinDocumentosAnterioresLosAgregaDeUna()
+    <Fact> Public Sub SinDocumentosAnterioresLosAgregaDeUna()
         Dim d As Integer = Documento()
         Usuario("itemDocumento::2").Leer("/forms/doc/catalogos.aspx?c=" & cats(2) & "&d=" & d)
         Assert.Equal("Correa:30:19:0:35.70", Items(d))
     End Sub
 
-    <Fact> Public Sub Trabajo21_AgregaLosMarcadosConPrecioImpuestoYDescuento()
+    <Fact> Public Sub AgregaLosMarcadosConPrecioImpuestoYDescuento()
         Dim d As Integer = Documento()
         Aceptar(d, 1)
         Assert.Equal("Filtro:50:19:10:53.55", Items(d))

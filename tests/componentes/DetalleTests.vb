@@ -1,4 +1,4 @@
-''' <summary>Jobs 18 and 19: inc_detalle on its host page forms/doc/detalle.aspx?id=.</summary>
+''' <summary>inc_detalle on its host page forms/doc/detalle.aspx?id=.</summary>
 Public Class DetalleTests
     ''' <summary>
     ''' A quotation (type 3, so the auxiliary quantity is discarded; its subtype hides the incoterm) in
@@ -34,7 +34,7 @@ Public Class DetalleTests
         Return Regex.Match(html, "name=""([^""]+)"" value=""" & columna & """").Groups(1).Value
     End Function
 
-    <Fact> Public Sub Trabajo18_MuestraLosItemsDelDocumento()
+    <Fact> Public Sub MuestraLosItemsDelDocumento()
         Dim html As String = Usuario("doc_itemdocumento:vercosto:3", "doc_itemdocumento:vervalores:3").Leer(Ruta())
         Assert.Contains("foto.jpg</a>", Fila(html, "Motor"))
         Assert.Contains("FV - 42", Fila(html, "Motor"))
@@ -69,7 +69,7 @@ Public Class DetalleTests
         Next
     End Sub
 
-    <Fact> Public Sub Trabajo19_GuardaLaEleccionDeColumnasYLaLeeDeNuevo()
+    <Fact> Public Sub GuardaLaEleccionDeColumnasYLaLeeDeNuevo()
         Dim ruta As String = DetalleTests.Ruta()
         Dim nav As Navegador = Usuario()
         Dim html As String = nav.Leer(ruta)

@@ -1,4 +1,4 @@
-' Jobs 1-17 of the sync clients, run as the example (the sync service) runs them, on the example's input.
+' The sync clients' jobs, run as the example (the sync service) runs them, on the example's input.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class Trabajos
@@ -58,11 +58,11 @@ Public Class Trabajos
         Return Ej({cliente, "enviar", ENT & datos, ENT & tipos, ENT & config}.Concat(mas).ToArray())
     End Function
 
-    <Fact> Sub T01_telrezo_lee_filas_del_ERP()
+    <Fact> Sub telrezo_lee_filas_del_ERP()
         Assert.Equal("2" & vbLf & "S001|TALLER NORTE|CALLE 1 # 2-3|900100||ANA PEREZ|6011111|A" & vbLf & "S002|TALLER SUR|CARRERA 9 # 8-7|900100||LUIS GOMEZ|6012222|A", Ej("telrezo", "contar", "20240101"))
     End Sub
 
-    <Fact> Sub T02_telrezo_trae_clientes_y_sucursales()
+    <Fact> Sub telrezo_trae_clientes_y_sucursales()
         Assert.Equal("True", Ej("telrezo", "clientes", "20230101"))
         Assert.Equal("900100|1|A;800200|2|B", Filas(Samm("select tercero_codigo, id_estadotercero, clasificacion from ter_tercero where uid='0000-ejemplo' order by id")))
         Assert.Equal("S001-TALLER NORTE|900100|6011111;S002-TALLER SUR|900100|6012222;S003-FLOTA ANDINA|800200|No Aplica", Filas(Samm("select sucursal, ter_tercero_tercero_nit, telefono from view_ter_sucursal where uid='0000-ejemplo' order by id")))
@@ -71,7 +71,7 @@ Public Class Trabajos
         Assert.Equal("3", Uno("select count(*) from ter_sucursal where uid='0000-ejemplo'"))
     End Sub
 
-    <Fact> Sub T03_telrezo_trae_repuestos_y_actividades()
+    <Fact> Sub telrezo_trae_repuestos_y_actividades()
         ' a row that samm refuses stops the job with its error, and the date does not move
         Assert.Contains("f_bln_traerRepuestos", Rechazando("telrezo", "repuestos", "20240101")?.Message)
         Assert.Equal("", Aplicacion.f_str_parametroGeneral("fecharepuestos", "interfaz", "01"))
@@ -81,32 +81,32 @@ Public Class Trabajos
         Assert.Equal("CAMBIO DE ACEITE", Uno("select catalogo_actividad from cat_catalogo_actividad where uid='0000-ejemplo'"))
     End Sub
 
-    <Fact> Sub T04_telrezo_actualiza_precios()
+    <Fact> Sub telrezo_actualiza_precios()
         Assert.Equal("True", Ej("telrezo", "precios", "20240101"))
         Assert.Equal("45.5|True|FILTRO DE ACEITE|True", Filas(Samm("select c.precioventa, c.esnacional, r.catalogo_repuesto, r.vigente from cat_catalogo c join cat_catalogo_repuesto r on r.id=c.id where c.id=9001")))
         Assert.Equal("1", Uno("select count(*) from cat_catalogo where uid='0000-ejemplo'"))
     End Sub
 
-    <Fact> Sub T05_telrezo_actualiza_sucursales()
+    <Fact> Sub telrezo_actualiza_sucursales()
         Ej("telrezo", "clientes", "20230101")
         Erp("update srona set naadr2 = 'CALLE 50' where nanum = 'S002'; update sronf set nfphno = '6019999' where nfnum = 'S002'")
         Assert.Equal("True", Ej("telrezo", "sucursales", "20240101"))
         Assert.Equal("CALLE 1 # 2-3|6011111;CALLE 50|6019999", Filas(Samm("select direccion, telefono from ter_sucursal where uid='0000-ejemplo' and sucursal_codigo in ('S001','S002') order by id")))
     End Sub
 
-    <Fact> Sub T06_telrezo_trae_facturas()
+    <Fact> Sub telrezo_trae_facturas()
         Assert.Equal("True", Ej("telrezo", "facturas", "20240101"))
         Assert.Equal("10", Uno("select costoplaneado from doc_itemdocumento where id=9001"))
         Assert.Equal("FAC|F0001", Filas(Samm("select e.estadotipodocumento_codigo, h.descripcion from doc_documento d join doc_estadotipodocumento e on e.id=d.id_estadotipodocumento join doc_historialestado h on h.id_documento=d.id where d.id=9001")))
     End Sub
 
-    <Fact> Sub T07_telrezo_trae_traslados()
+    <Fact> Sub telrezo_trae_traslados()
         Assert.Equal("traslados hasta " & Now.ToString("yyyyMMdd") & "093015", Ej("telrezo", "traslados"))
         ' OT item: +2 and +30 from RQS2, -1 and -15 from DVS3; RQS77 matches no item
         Assert.Equal("9001|1|15|9001;9002|2|30|9001;9003|1|15|0", Filas(Samm("select id, cantidadejecutado, costoplaneado, id_bodega from doc_itemdocumento where id in (9001,9002,9003) order by id")))
     End Sub
 
-    <Fact> Sub T08_telrezo_envia_al_ERP_o_a_INSASW()
+    <Fact> Sub telrezo_envia_al_ERP_o_a_INSASW()
         Enviar("telrezo", "telrezo/datos.xml", "telrezo/tipoDatos.xml", "telrezo/configuracion.xml")
         Dim lineas() As String = File.ReadAllLines("salida/INSASW.txt")
         Assert.Equal(6, lineas.Length)
@@ -125,12 +125,12 @@ Public Class Trabajos
         Assert.Contains("values ('OTS1','R100','4','10',", File.ReadAllLines("salida/INSASW.txt")(6))
     End Sub
 
-    <Fact> Sub T09_jalvenia_lee_filas_por_ODBC()
+    <Fact> Sub jalvenia_lee_filas_por_ODBC()
         Assert.StartsWith("3" & vbLf & "S001|TALLER NORTE|", Ej("jalvenia", "contar", "20231101"))
         Assert.Equal("0" & vbLf, Ej("jalvenia", "contar", "20240106"))
     End Sub
 
-    <Fact> Sub T10_jalvenia_trae_clientes()
+    <Fact> Sub jalvenia_trae_clientes()
         ' a blank fixed-width status is empty: inactive
         Erp("update srona set nastat = ' ' where nanum = 'S001'")
         Assert.Equal("True", Ej("jalvenia", "clientes", "20240101"))
@@ -139,21 +139,21 @@ Public Class Trabajos
         Assert.Equal(14, Aplicacion.f_str_parametroGeneral("fechaclientes", "interfaz", "01").Length)
     End Sub
 
-    <Fact> Sub T11_jalvenia_trae_repuestos()
+    <Fact> Sub jalvenia_trae_repuestos()
         Assert.Contains("f_bln_traerRepuestos", Rechazando("jalvenia", "repuestos", "20240101")?.Message)
         Assert.Equal("", Aplicacion.f_str_parametroGeneral("fecharepuestos", "interfaz", "01"))
         Assert.Equal("True", Ej("jalvenia", "repuestos", "20240101"))
         Assert.Equal("A300|3|80|9001;R100|3|40|9001;R200|3|30|9001;R400|3|12.25|0", Filas(Samm("select catalogo_codigo, id_subtipocatalogo, precioventa, id_familia from cat_catalogo where uid='0000-ejemplo' order by 1")))
     End Sub
 
-    <Fact> Sub T12_jalvenia_escribe_la_exportacion_de_ancho_fijo()
+    <Fact> Sub jalvenia_escribe_la_exportacion_de_ancho_fijo()
         Enviar("jalvenia", "jalvenia/datos.xml", "jalvenia/tipoDatos.xml", "jalvenia/configuracion.xml")
         ' text padded right, decimals "45,5" -> 45 + 50 zero-padded left, longer text cut; file named after the key
         Assert.Equal({"OTS1      20240115900100      R100      0000400000000004550",
                       "OTS1      20240115900100      R200-AIRE-0000200000000003112"}, File.ReadAllLines("salida/uno/OTS1RVSA.RI"))
     End Sub
 
-    <Fact> Sub T13_lanvemex_escribe_los_impuestos_en_XML()
+    <Fact> Sub lanvemex_escribe_los_impuestos_en_XML()
         Enviar("lanvemex", "lanvemex/datos.xml", "lanvemex/tipoDatos.xml", "lanvemex/configuracion.xml")
         Dim ds As New DataSet
         ds.ReadXml("salida/siigo/Cotizacion.xml")
@@ -161,7 +161,7 @@ Public Class Trabajos
         Assert.Equal(1, ds.Tables.Count)
     End Sub
 
-    <Fact> Sub T14_cylanix_envia_a_SAP()
+    <Fact> Sub cylanix_envia_a_SAP()
         Dim antes As String = Now.ToString("yyyyMMddHHmmss")
         Assert.Equal("enviado" & vbLf & "SAP recibió OCRD: OCRD(1), OCRD-CardCode(3)", Enviar("cylanix", "cylanix/sencillo.xml", "cylanix/tipoSencillo.xml", "cylanix/configSencillo.xml"))
         Assert.Equal("Add|CardCode|C900100", Filas(CType(Controlador.Recibidos(0), DataSet).Tables(0).DefaultView.ToTable(False, "OperacionRealizada", "Nombre", "Valor")))
@@ -176,7 +176,7 @@ Public Class Trabajos
         Next
     End Sub
 
-    <Fact> Sub T14b_cylanix_parte_el_cargo_en_repuestos_y_mano_de_obra()
+    <Fact> Sub cylanix_parte_el_cargo_en_repuestos_y_mano_de_obra()
         Dim r As String = Enviar("cylanix", "cylanix/cargo.xml", "cylanix/tipoDatos.xml", "cylanix/configuracion.xml")
         Assert.EndsWith("SAP recibió OIGE: OIGE(1), OIGE-DocNum(3), lineas-1(1), lineas-DocNum-1(3), lineas-2(1), lineas-DocNum-2(3)" & vbLf & "SAP recibió OINV: OINV(1), OINV-DocNum(3), lineas-1(1), lineas-DocNum-1(3)", r)
         Assert.Equal("R100;R200", String.Join(";", From t As DataTable In CType(Controlador.Recibidos(0), DataSet).Tables Where t.TableName.StartsWith("lineas-DocNum") Select t.Rows(0)("ValorColumna")))
@@ -191,7 +191,7 @@ Public Class Trabajos
         Assert.EndsWith("SAP recibió OINV: OINV(1), OINV-DocNum(3), mano-1(1), mano-DocNum-1(1)", Ej("cylanix", "enviar", archivo, ENT & "cylanix/tipoDatos.xml", ENT & "cylanix/configuracion.xml"))
     End Sub
 
-    <Fact> Sub T15_cylanix_maneja_la_respuesta_de_SAP()
+    <Fact> Sub cylanix_maneja_la_respuesta_de_SAP()
         ' traslado: closed, SAP's entry as code, SAP's costs of entry 4 added to the OT item the transfer comes from
         Assert.EndsWith("4|CER|#Cierre de traslado por envío a SAP: 4", Enviar("cylanix", "cylanix/traslado.xml", "cylanix/tipoDatos.xml", "cylanix/configuracion.xml", "9004", "doc_documento.traslado"))
         Assert.Equal("9001|25;9002|0;9004|0", Filas(Samm("select id, costoejecutado from doc_itemdocumento where id in (9001,9002,9004) order by id")))
@@ -200,11 +200,11 @@ Public Class Trabajos
         Assert.EndsWith("5|APR|#Envío de orden a SAP: 5", Enviar("cylanix", "cylanix/cotizacion.xml", "cylanix/tipoDatos.xml", "cylanix/configuracion.xml", "9005", "doc_documento.cotizacion"))
     End Sub
 
-    <Fact> Sub T16_cylanix_existencias()
+    <Fact> Sub cylanix_existencias()
         Assert.Equal("R100|B01|10.000000|3.000000|2.000000|7.000000", Ej("cylanix", "existencias", "R100", "B01"))
     End Sub
 
-    <Fact> Sub T17_cylanix_costos_del_traslado()
+    <Fact> Sub cylanix_costos_del_traslado()
         Assert.Equal("R100|2.000000|12.500000" & vbLf & "R500|1.000000|7.000000", Ej("cylanix", "costos", "4"))
     End Sub
 
