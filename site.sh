@@ -27,12 +27,12 @@ s_construir() {
 s_armar() {
   rm -rf "$SITIO"
   mkdir -p "$SITIO/bin"
-  cp 004_sammweb/src/web.config "$SITIO/"
-  cp -r 004_sammweb/src/forms 004_sammweb/src/imagenes 004_sammweb/src/scripts "$SITIO/"
-  for d in 004_sammweb/src stubs/signin 002_sammcomponentes/src; do
+  cp sammweb/src/web.config "$SITIO/"
+  cp -r sammweb/src/forms sammweb/src/imagenes sammweb/src/scripts "$SITIO/"
+  for d in sammweb/src stubs/signin sammcomponentes/src; do
     if [ -d "$d/bin/Debug/net48" ]; then cp "$d"/bin/Debug/net48/*.dll "$SITIO/bin/"; fi
   done
-  find 002_sammcomponentes \( -name bin -o -name obj \) -prune -o \( -name '*.aspx' -o -name '*.ascx' \) -print | while read -r f; do
+  find sammcomponentes \( -name bin -o -name obj \) -prune -o \( -name '*.aspx' -o -name '*.ascx' \) -print | while read -r f; do
     clase=$(grep -oE 'Inherits="[^"]+"' "$f" | head -1 | cut -d'"' -f2)
     destino=$(echo "${clase##*.}" | sed -E 's#^([^_]+)_([^_]+)_#\1/\2/#')
     mkdir -p "$SITIO/$(dirname "$destino")"
