@@ -8,7 +8,7 @@ using samm_logica;
 
 namespace samm_web {
   /// <summary>
-  /// The general-settings page's sections: the controls its properties wrap, the tabs, and the
+  /// The general-settings page's sections, with the controls that its properties wrap and the tabs:
   /// four sections, each saved in gen_config under its tab's key as modulo and the control's name
   /// without its prefix as config (txt_correoPuerto -> "correoPuerto").
   /// </summary>
