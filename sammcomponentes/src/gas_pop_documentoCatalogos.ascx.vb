@@ -233,11 +233,11 @@ Partial Public Class controles_gas_pop_documentoCatalogos
                 MyBase.OnAceptar(New System.Web.UI.WebControls.CommandEventArgs("itemDocumento", ""))
             End If
         Else
-            Dim error2 As String = " no hay documentos habilitados"
-            Dim p_str_error2 As String = ""
-            Dim a_doc_itemDocumento2 As New capadatos.samm_datos.doc_itemDocumento(samm_web.web.f_int_usuarioActual)
-            p_str_error2 = samm_logica.Documento.f_str_guardarItemDocumento(a_doc_itemDocumento2, True, samm_web.web.f_str_licencia(True), samm_web.web.f_str_empresaActual("doc_itemdocumento"), samm_web.web.f_int_usuarioActual, True, 0, "")
-            lblMensaje.Text = error2 & ": " & p_str_error2
+            Dim str_mensaje As String = " no hay documentos habilitados"
+            Dim p_str_error As String = ""
+            Dim a_doc_itemDocumento As New capadatos.samm_datos.doc_itemDocumento(samm_web.web.f_int_usuarioActual)
+            p_str_error = samm_logica.Documento.f_str_guardarItemDocumento(a_doc_itemDocumento, True, samm_web.web.f_str_licencia(True), samm_web.web.f_str_empresaActual("doc_itemdocumento"), samm_web.web.f_int_usuarioActual, True, 0, "")
+            lblMensaje.Text = str_mensaje & ": " & p_str_error
         End If
     End Sub
 

@@ -356,8 +356,8 @@ Namespace UNO
                     End With
                 Next
             Else
-                Dim v_obj_config2 As New gen_config(0)
-                With v_obj_config2
+                Dim v_obj_configNuevo As New gen_config(0)
+                With v_obj_configNuevo
                     .a_str_config = "fecha" & p_enu_maestros.ToString
                     .a_str_modulo = "interfaz"
                     .a_str_valor = Now.ToString("yyyyMMddHHmmss")
